@@ -1,0 +1,6 @@
+Imports System.Windows.threading
+
+Partial Public Class ReadTags
+    Inherits Global.System.Windows.Window
+
+End Class
