@@ -121,14 +121,10 @@ Partial Module Code
     Public MESSAGE3 As String
     Public MESSAGE4 As String
     Public READFILEMESSAGE As String
-    Public LINEWITHTABS As String
-    Public TABSPACEDLINE As String
-    Public CURRENT_LINE As String
     Public WRITE_LINE As String
     Public NEWLINE As String
     Public DUMMYLINE As String
     Public OLDLINE As String
-    Public LOCALCHARACTER As String
     Public LINEtoDISPLAY As String
     Public LINESTART As String
     Public LINECONTENTS As String
@@ -137,7 +133,6 @@ Partial Module Code
     Public TAGID As String
     Public TAGIDALPHA As String
     Public TAGTEAMNUMBER As String
-    Public THISLINETAG As String
     Public LASTLINETAG As String
     Public INPUT_LINE As String
     Public COMMAND_LINE As String
@@ -146,8 +141,6 @@ Partial Module Code
     Public RECORDTEXT As String
     Public RECORDLINE As String
     Public ONETAGRECORD As String
-    Public DATALINE As String
-    Public STRIPPEDSTRING As String
     Public EVENTTIME As Date
     Public MANUALFINISHTIME As Date
     Public RECOGNISEDFINISHTIME As Date
@@ -156,15 +149,8 @@ Partial Module Code
     Public RECOGNISEDFINISHTIMESTRING As String
     Public DEFAULTFINISHTIME As String
     Public TEAMRANK As Long
-    Public FIRSTRANK As Long
-    Public SECONDRANK As Long
     Public INDEX1() As Long
     Public INDEX2() As Long
-    Public RANKORDER1 As Long
-    Public RANKORDER2 As Long
-    Public RANKORDER3 As Long
-    Public RANKORDER4 As Long
-    Public RANKORDER5 As Long
     Public LINERANK1 As Long
     Public LINERANK2 As Long
     Public LINERANK3 As Long
@@ -191,10 +177,7 @@ Partial Module Code
     Public ERROR1 As Boolean
     Public ERROR2 As Boolean
     Public NOTSAVED As Boolean
-    Public BYTE0 As String
-    Public BYTE1 As String
     Public BYTE2 As String
-    Public BYTE3 As String
     Public BYTE4 As String
     Public BYTE5 As String
     Public BYTE6 As String
@@ -214,8 +197,6 @@ Partial Module Code
     Public CheckSum As Long
     Public SECURECHECK As Long
     Public SECURESUM As Long
-    Public BASEIDSUM As Long
-    Public DECIN As Long
     Public DECOUT As Long
     Public SORT1 As Long
     Public SORT2 As Long
@@ -227,7 +208,6 @@ Partial Module Code
     Public EIGHTHSOFSECONDS As Long
     Public PUNCHEIGHTHS As Long
     Public PUNCHREFERENCETIME As Date
-    Public TAGREFERENCETIME As Date
     Public EVENTSTARTTIME As Date
     Public READFILENUMBER As Integer
     Public DEPARTTIME As Date
@@ -257,7 +237,6 @@ Partial Module Code
     Public PUNCHNUM As String
     Public PUNCHDECIMAL As String
     Public TAGNUM As String
-    Public TAGDECIMAL As String
     Public OLDTAGDECIMAL As String
     Public PORTABORT As Boolean
     Public FILEOPENED As Boolean
@@ -287,23 +266,17 @@ Partial Module Code
     ''' DeleteEvent clears this folder. It looks only at the folder's own files and direct
     ''' subfolders.
     ''' </summary>
-    Public PARENTPATH As String
     Public CONDENSED As String
     Public SHORTCONDENSED As String
     Public TEMPCONDENSED As String
     Public TEAMRAMFILE() As String
     Public TEAMSOURCESTRING As String
-    Public SCOREDLINETAG As String
     Public SOURCELINETAG As String
     Public TEAMLINETAGS As String
-    Public DIRNAME As String
-    Public FOUNDDIR As String
     Public THISFILENAME As String
     Public LASTLINESENT As String
     Public SEQUENCESCOREFILE() As String
     Public SEQUENCERAMFILE() As String
-    Public DONEXTINLOOP As Boolean
-    Public DIREXISTS As Boolean
     Public KILLNOFILEMESSAGE As Boolean
     Public STATECOUNTER As Long
     Public ENDLINE As Long

@@ -7,7 +7,6 @@ Imports System.Windows.Forms
 Partial Public Class HelpMaster
     Inherits System.Windows.Window
 
-    Private Button As Integer
 
     Friend WithEvents WPFHelpMaster As HelpMaster
     Friend WithEvents MainGrid As System.Windows.Controls.Grid
