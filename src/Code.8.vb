@@ -157,8 +157,8 @@ Partial Module Code
 
         ' Only the first call closes any leftover tag-number window and makes a new one; later
         ' calls show the stored window again.
-        If TeamTagNumbersLoaded = False Then
-            TeamTagNumbersLoaded = True
+        If RogaineID.TeamTagNumbersLoaded = False Then
+            RogaineID.TeamTagNumbersLoaded = True
 
             Dim obj As TeamTagNumbers
 

@@ -43,6 +43,28 @@ Partial Module Code
     Public MESSAGE_WINDOW As Object
     Public AUTO_TAG_NUMS As AutoTagNums
     Public HELP_DIALOG As HelpDialog
+    ''' <summary>
+    ''' Rolling and background results, shared by ReadTags, Results, ScrollWindow and BasicReader.
+    ''' </summary>
+    Public ROLLINGDISPLAY As Boolean
+    Public BackGroundResults As Boolean
+    Public CoursesToSearch() As String
+    Public SCROLLHEADER As String
+    Public SCROLLHEADER1 As String
+    Public PrintfileName As String
+    Public CategoryFile() As String
+    ''' <summary>
+    ''' The Results window's choices, which ReadTags sets for the rolling results.
+    ''' </summary>
+    Public mnuAllResults_Checked As Boolean
+    Public mnuCatResults_Checked As Boolean
+    Public mnuWinners_Checked As Boolean
+    Public mnuFinishTime_Checked As Boolean
+    Public mnuGROSS_Checked As Boolean
+    Public mnuNAMES_Checked As Boolean
+    Public mnuHideUnscored_Checked As Boolean
+    Public Check2_Checked As Boolean
+    Public Check4_Checked As Boolean
     Public COLORA As Byte
     Public COLORR As Byte
     Public COLORG As Byte

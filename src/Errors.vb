@@ -3,7 +3,7 @@ Imports System.Windows.Input
 
 Module Errors
 
-    Private PunchList() As String
+    Public PunchList() As String
     Private PunchCodes() As String
     Private FileLines() As String
     Private MajorCats() As String
