@@ -349,16 +349,16 @@ Public Class Daylight
         Dim DayDiff As Long
         ' DayDiff is minutes from the suggested date to the saved date. It is 0 when they match,
         ' positive when the saved date is later and negative when it is earlier.
-        DayDiff = DateDiff(DateInterval.Minute, SUGGESTEDDATE, CHANGEDATE)
+        DayDiff = DateDiff(DateInterval.Minute, CDate(SUGGESTEDDATE), CDate(CHANGEDATE))
         Dim TimeOut As String
         Dim Hours As Double
         Hours = TIMESHIFT / 3600
         Dim FinishDiff, EarlyDiff As Long
-        FinishDiff = DateDiff(DateInterval.Minute, EARLIESTPUNCH, FINALFINISHTIME)
-        EarlyDiff = DateDiff(DateInterval.Minute, EARLIESTPUNCH, SUGGESTEDDATE)
+        FinishDiff = DateDiff(DateInterval.Minute, CDate(EARLIESTPUNCH), CDate(FINALFINISHTIME))
+        EarlyDiff = DateDiff(DateInterval.Minute, CDate(EARLIESTPUNCH), CDate(SUGGESTEDDATE))
         ' When a change date is saved, the earliest-punch offset is measured to it rather than to
         ' the suggestion.
-        If CHANGEDATE <> "" Then EarlyDiff = DateDiff(DateInterval.Minute, EARLIESTPUNCH, CHANGEDATE)
+        If CHANGEDATE <> "" Then EarlyDiff = DateDiff(DateInterval.Minute, CDate(EARLIESTPUNCH), CDate(CHANGEDATE))
         TimeOut = "The earliest Punch clock is " & EARLIESTPUNCH & vbCrLf _
             & "Your latest Finish time is " & FINALFINISHTIME & vbCrLf
         ' Only the first matching branch adds text. If none match, the box shows just the earliest
