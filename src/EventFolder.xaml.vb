@@ -157,6 +157,7 @@ Err_Handler:
         'RESET TO THE STARTUP VALUES
         RogaineID.EventFormUsed = False
         Label2.Text = StartupFolder
+        SelectedFolder = StartupFolder
         Text1.Text = StartupEvent
     End Sub
 

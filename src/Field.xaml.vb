@@ -751,6 +751,7 @@ Public Class Field
         ' TEXT_WINDOW is shown once and tracked by TEXTVISIBLE; Close_Form closes it along with
         ' this window.
         If TEXTVISIBLE = False Then
+            TEXT_WINDOW = New TextWindow
             TEXT_WINDOW.Show()
             TEXTVISIBLE = True
         End If
