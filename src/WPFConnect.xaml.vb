@@ -348,9 +348,9 @@ Public Class Connect
         End If
         If TEXTVISIBLE Then
             Dim MyForm As Window
-            ' The text window is handed back to the window named RogaineID.
+            ' The text window is handed back to the window named WPFRogaineID.
             For Each MyForm In Application.Current.Windows
-                If MyForm.Name = "RogaineID" Then
+                If MyForm.Name = "WPFRogaineID" Then
                     TEXT_WINDOW.LastWindow = MyForm
                 End If
             Next
