@@ -8,14 +8,6 @@ Partial Public Class HelpMaster
     Inherits System.Windows.Window
 
 
-    Friend WithEvents WPFHelpMaster As HelpMaster
-    Friend WithEvents MainGrid As System.Windows.Controls.Grid
-    Friend WithEvents BackCanvas As System.Windows.Controls.Canvas
-    Friend WithEvents Label1 As System.Windows.Controls.Label
-    Friend WithEvents Command1 As System.Windows.Controls.Button
-    Friend WithEvents Command4 As System.Windows.Controls.Button
-    Private _contentLoaded As Boolean
-
 #Region "Help Text"
     ''' <summary>
     ''' Builds the text for the current page of the punch flash topic and shows it. Every topic

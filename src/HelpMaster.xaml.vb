@@ -11,7 +11,6 @@ Partial Public Class HelpMaster
     Private ShowNext As Boolean
     Private ShowBack As Boolean
     Public Shared FormLoaded As Boolean
-    Friend WithEvents List1 As ListBox
 
     Private Sub Form_UnloadHandler(sender As Object, e As EventArgs) Handles Me.Closed
         Form_Unload()

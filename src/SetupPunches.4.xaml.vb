@@ -129,7 +129,7 @@ Partial Public Class SetupPunches
             Else
                 ' The reference time is built only when every field is in range, and seconds are
                 ' always 0.
-                Dim T2 As Date = New DateTime(Val(EVENTYEAR), Val(EVENTMONTH), Val(EVENTDATE), Val(EVENTHOURS), Val(EVENTMINUTES), 0, 0)
+                Dim T2 As Date = New DateTime(CInt(Val(EVENTYEAR)), CInt(Val(EVENTMONTH)), CInt(Val(EVENTDATE)), CInt(Val(EVENTHOURS)), CInt(Val(EVENTMINUTES)), 0, 0)
                 PUNCHREFERENCETIME = T2
             End If
             If Err.Number Then AddToLOG()

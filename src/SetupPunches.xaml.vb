@@ -90,55 +90,6 @@ Partial Public Class SetupPunches
     Dim Magnification As Double
     Dim FormJustLoaded As Boolean
 
-    Friend WithEvents WPFSetupPunches As SetupPunches
-    Friend WithEvents MainGrid As Grid
-    Friend WithEvents BackCanvas As Canvas
-    Friend WithEvents menu As Menu
-    Friend WithEvents MnuDayLight As MenuItem
-    Friend WithEvents MnuHelp As MenuItem
-    Friend WithEvents MnuBack As MenuItem
-    Friend WithEvents MnuOptions As MenuItem
-    Friend WithEvents MnuAutoTime As MenuItem
-    Friend WithEvents MnuTools As MenuItem
-    Friend WithEvents MnuToolsHelp As MenuItem
-    Friend WithEvents MnuRefLoad As MenuItem
-    Friend WithEvents MnuDisplayOnly As MenuItem
-    Friend WithEvents MnuManufacture As MenuItem
-    Friend WithEvents MnuADVANCED As MenuItem
-    Friend WithEvents MnuAdvancedHelp As MenuItem
-    Friend WithEvents Frame1 As Frame
-    Friend WithEvents Text1 As TextBox
-    Friend WithEvents Frame2 As Frame
-    Friend WithEvents Text2 As TextBox
-    Friend WithEvents Label6 As Label
-    Friend WithEvents Label1 As Label
-    Friend WithEvents Frame5 As Frame
-    Friend WithEvents Text3 As TextBox
-    Friend WithEvents Text4 As TextBox
-    Friend WithEvents Frame4Frame As Frame
-    Friend WithEvents Frame4 As Label
-    Friend WithEvents Label2 As Label
-    Friend WithEvents Command1 As System.Windows.Controls.Button
-    Friend WithEvents Command9 As System.Windows.Controls.Button
-    Friend WithEvents Frame6 As Frame
-    Friend WithEvents Text5 As TextBox
-    Friend WithEvents Frame8 As Frame
-    Friend WithEvents Label3 As Label
-    Friend WithEvents Label5 As Label
-    Friend WithEvents Label8 As Label
-    Friend WithEvents Command7 As System.Windows.Controls.Button
-    Friend WithEvents DTPicker2text As TextBox
-    Friend WithEvents Frame7 As Frame
-    Friend WithEvents Frame7Label As Label
-    Friend WithEvents Option1 As RadioButton
-    Friend WithEvents Option3 As RadioButton
-    Friend WithEvents Frame11 As Frame
-    Friend WithEvents Frame11Label As Label
-    Friend WithEvents Text8_0 As TextBox
-    Friend WithEvents Text8_1 As TextBox
-    Friend WithEvents Text8_2 As TextBox
-    Friend WithEvents Text8_3 As TextBox
-    Friend WithEvents Text8_4 As TextBox
 
     ''' <summary>
     ''' InitializeComponent must run first, so every WithEvents control is created before any
