@@ -90,7 +90,6 @@ Partial Public Class SetupPunches
     Dim Magnification As Double
     Dim FormJustLoaded As Boolean
 
-
     ''' <summary>
     ''' InitializeComponent must run first, so every WithEvents control is created before any
     ''' handler can fire.
