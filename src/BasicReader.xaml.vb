@@ -1503,12 +1503,12 @@ Public Class BasicReader
         RESULT_S.Show()
 
         RESULT_S.MnuWinners_Click() ' just for winners list
-        PrintThisCourse()
+        RESULT_S.PrintThisCourse()
         Beep()
 
         RESULT_S.MnuAllResults_Click()
 
-        PrintThisCourse()
+        RESULT_S.PrintThisCourse()
         Beep()
 
         Label24.Content = ("")

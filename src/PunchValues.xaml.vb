@@ -110,7 +110,7 @@ Class PunchValues
         ' A leading digit means a label is wanted, so the second field is compared; otherwise the
         ' code in the first field is compared. The match ignores case.
         Punch = Text1.Text ' Which punch is wanted .. not always zero, confusing ?
-        PunchNUM = Left(Punch, 1)
+        PunchNUM = Strings.Left(Punch, 1)
         If IsCharNumber(PunchNUM) Then IsNumber = True
 
         If UBound(PunchFile) > 4 Then
@@ -326,7 +326,7 @@ Class PunchValues
                 Label3.Text = "Group Master Punch"
                 Text1.ToolTip = "Type the punch number you want this punch To represent. "
                 ' Keeps an existing group number: "GROUP-12" puts 12 back in the search box.
-                If Left(Text4.Text, 1) = "G" Then
+                If Strings.Left(Text4.Text, 1) = "G" Then
                     Dim Dash As Integer = InStr(2, Text4.Text, "-")
                     Text1.Text = Right(Text4.Text, Len(Text4.Text) - Dash)
                 Else
@@ -382,7 +382,7 @@ Class PunchValues
             LowLine = IndexInFile - PrevLines : HighLine = IndexInFile - 1 ' Lowline-highline zoom
             For s = LowLine To HighLine ' Bring previous lines into main window
                 LINEWITHTABS = PunchFile(s) : Space_the_Tabs() ' Line, with punchtime, name replaces both CP, Label
-                If InStr(10, TABSPACEDLINE, """", CompareMethod.Text) <> 0 Then TABSPACEDLINE = Left(TABSPACEDLINE, 40) ' Experimental. Add Garmin comment, max.
+                If InStr(10, TABSPACEDLINE, """", CompareMethod.Text) <> 0 Then TABSPACEDLINE = Strings.Left(TABSPACEDLINE, 40) ' Experimental. Add Garmin comment, max.
                 Label2.Text += TABSPACEDLINE & vbCrLf
             Next
         End If
@@ -446,7 +446,7 @@ Class PunchValues
         If UBound(PunchFile) = 4 Then ' Empty PunchFile
 
 
-        ElseIf Left(UCase(PunchFile(IndexInFile + 1)), 4) = "END:" And MnuAddPunch.IsChecked Then
+        ElseIf Strings.Left(UCase(PunchFile(IndexInFile + 1)), 4) = "END:" And MnuAddPunch.IsChecked Then
             Text5Visible(True)
             If Text5.Text <> "" Then ExtendPunchFile()
         Else
@@ -497,6 +497,11 @@ Class PunchValues
             DISPLAYOBJECT.Close() ' Better to be shut by main prog.
         Catch ex As Exception
         End Try
+    End Sub
+    ''' <summary>
+    ''' The Display tells its CallingForm of each click here. This window needs nothing from it.
+    ''' </summary>
+    Public Sub StatusFromDisplay()
     End Sub
     Sub CloseForm()
         RogaineID.QuitButton = True
@@ -580,7 +585,7 @@ Class PunchValues
             Punch = LineInput(FileN)
             ReDim Preserve OtherPunchFile(UBound(OtherPunchFile) + 1)
             OtherPunchFile(UBound(OtherPunchFile)) = Punch
-            If Left(Punch, 4) = "END:" Then Exit While
+            If Strings.Left(Punch, 4) = "END:" Then Exit While
         End While
         FileClose(FileN)
         ' Start with second line cos the first is the column headers
@@ -771,7 +776,7 @@ Class PunchValues
             ' the loop from 1 skips, and the last element stays empty.
             OtherPunchFile(UBound(OtherPunchFile)) = Punch
             ReDim Preserve OtherPunchFile(UBound(OtherPunchFile) + 1)
-            If Left(Punch, 4) = "END:" Then Exit While
+            If Strings.Left(Punch, 4) = "END:" Then Exit While
         End While
         FileClose(FileN)
         ' Start with second line cos the first is the column headers
@@ -969,7 +974,7 @@ Class PunchValues
             ' Points are guessed from the label by dropping its last digit and multiplying by ten:
             ' "64" gives 60, and "105" gives 100. Above 110 the value is divided by ten again, so
             ' "125" gives 120 and then 12.
-            Dim X As Double = 10 * Val(Left(Text2.Text, Len(Text2.Text) - 1))
+            Dim X As Double = 10 * Val(Strings.Left(Text2.Text, Len(Text2.Text) - 1))
             If X > 110 Then X = X / 10
 
             ' Str puts a leading space on a non-negative number, and dropping the first character
@@ -977,7 +982,7 @@ Class PunchValues
             Dim A As String = Right(Str(X), Len(Str(X)) - 1)
             ' The last digit is then forced to 0: 60 stays "60", and 12 becomes "10". A one-digit
             ' label gives "0".
-            A = Left(A, Len(A) - 1) & "0"
+            A = Strings.Left(A, Len(A) - 1) & "0"
             Text3.Text = A
             UpdateLine()
         End If
@@ -1098,7 +1103,7 @@ Class PunchValues
         Dim Status As String = Text4.Text() ' save status flag
 
         ' Looks for a line whose label, the second field, equals the number in the search box.
-        If Left(Text4.Text, 1) = "G" Then
+        If Strings.Left(Text4.Text, 1) = "G" Then
             For t = 4 To UBound(PunchFile)
                 CURRENT_LINE = PunchFile(t)
                 StripToTab() : StripToTab() ' Pull out the punch ID, Label
@@ -1124,7 +1129,7 @@ Class PunchValues
         ' and are replaced by ten times the label without its last digit. This replacement has no
         ' divide by ten.
         If CStr(Val(Text3.Text)) <> Text3.Text And Text3.Text <> "" Then
-            Dim X As Double = 10 * Val(Left(Text2.Text, Len(Text2.Text) - 1))
+            Dim X As Double = 10 * Val(Strings.Left(Text2.Text, Len(Text2.Text) - 1))
             Text3.Text = Right(Str(X), Len(Str(X)) - 1)
             MESSAGEACTIVE = True
             MsgBox("Punch values must be numeric values. Changing value to default value.")
@@ -1174,7 +1179,7 @@ Class PunchValues
         Dim x As String
 
         For s = 4 To UBound(PunchFile) - 1
-            x = Left(PunchFile(s), 3)
+            x = Strings.Left(PunchFile(s), 3)
             If x = OldText5 Then
                 IndexInFile = s
                 ShowPunchFile()
@@ -1215,7 +1220,7 @@ Class PunchValues
             If BYTE0 <> "" Then FIRSTRANK = Val(BYTE0)
         ElseIf PunchSortOption = 4 Then ' Construct punchlabel index and add in numbers
             Strip1Tab() : Strip1Tab() : Strip1Tab()
-            If Left$(BYTE0, 2) = "G-" Then BYTE0 = "GROUP"
+            If Strings.Left(BYTE0, 2) = "G-" Then BYTE0 = "GROUP"
             ' DEPART has no case of its own, so it ranks 8 together with any unknown status. Lower
             ' ranks sort first.
             Select Case BYTE0
@@ -1277,7 +1282,7 @@ Class PunchValues
         ' A line is only handled once the buffer ends in CR LF, and those two characters are
         ' dropped before parsing.
         If Right(SerialPortCode.BUFFER, 2) = vbCrLf Then
-            CURRENT_LINE = Left(SerialPortCode.BUFFER, Len(SerialPortCode.BUFFER) - 2)
+            CURRENT_LINE = Strings.Left(SerialPortCode.BUFFER, Len(SerialPortCode.BUFFER) - 2)
             BUFFER = "" : ProcessBuffer()
         Else
             If SerialPortCode.COMCONNECTED Then
@@ -1418,12 +1423,12 @@ Class PunchValues
             Punch = LineInput(FN)
             ' s tracks the index the line is about to take, so PunchEndLine ends as the index of
             ' END:. A file with no END: leaves PunchEndLine unchanged.
-            If UCase(Left(Punch, 4)) = "END:" Then PunchEndLine = s
+            If UCase(Strings.Left(Punch, 4)) = "END:" Then PunchEndLine = s
             ReDim Preserve PunchFile(UBound(PunchFile) + 1) : PunchFile(UBound(PunchFile)) = Punch
             ReDim Preserve OrigPunchFile(UBound(OrigPunchFile) + 1)
             OrigPunchFile(UBound(OrigPunchFile)) = Punch
             s += 1
-            If UCase(Left(Punch, 4)) = "END:" Then Exit While
+            If UCase(Strings.Left(Punch, 4)) = "END:" Then Exit While
         End While
         FileClose(FN)
         ' Fewer than four lines cannot hold the header, the blank line, START: and END:, so this
@@ -1630,7 +1635,7 @@ Endmark2:
         If IsCharNumber(Text4Char) Then
             Text4Upper = Text4.Text
             If InStr(Text4Upper, "GROUP-", CompareMethod.Binary) <> 0 Then
-                MyString += Left(Text4Char, 1) : Text1.Text = MyString : Text4.Text = "GROUP-"
+                MyString += Strings.Left(Text4Char, 1) : Text1.Text = MyString : Text4.Text = "GROUP-"
             Else
                 Text4.Text = "" : VScroll2.Value = 1
             End If
@@ -1703,21 +1708,21 @@ Endmark2:
         If UBound(PunchFile) < UBound(OrigPunchFile) Then DRPCNT = UBound(PunchFile) - 1 ' Don't fall over
         For OrigPunchCount = 4 To DRPCNT
             OrigLine = OrigPunchFile(OrigPunchCount)
-            PunchID = Left(OrigLine, 3) : CheckCount = 0 ' Count to see if it's been duplicated in punchfile or lost
+            PunchID = Strings.Left(OrigLine, 3) : CheckCount = 0 ' Count to see if it's been duplicated in punchfile or lost
             For PunchCount = 4 To UBound(OrigPunchFile) - 1
                 If PunchCount > UBound(PunchFile) Then
                     CheckCount = 1
                     Exit For
                 End If
                 NewLine = PunchFile(PunchCount)
-                ReplaceLine = Left(NewLine, 3)
+                ReplaceLine = Strings.Left(NewLine, 3)
 
                 If PunchID = ReplaceLine Then
                     CheckCount += 1
                     ' Punch ID of punch in original matches that in the punchfile
                     If (CheckCount > 1) And (PunchCount > OrigPunchCount) Then
                         If StripTrailingTabs(OrigLine) <> StripTrailingTabs(NewLine) Then
-                            FindLine = Left(OrigLine, 3)
+                            FindLine = Strings.Left(OrigLine, 3)
                             LineMessage = " One Punch " & FindLine & " is on two lines which have different information." & vbCrLf _
                                  & " Line " & OrigPunchCount & " = " & OrigLine & vbCrLf _
                                  & " Line " & PunchCount & " = " & NewLine & vbCrLf
@@ -1741,7 +1746,7 @@ Endmark2:
                                     ErrorMessage += "Fatal error on line " & PunchCount & vbCrLf
                             End If
                         Else
-                            FindLine = Left(OrigLine, 3)
+                            FindLine = Strings.Left(OrigLine, 3)
                             LineMessage = " One Punch " & FindLine & " is duplicated on two lines " & OrigPunchCount & ", " & PunchCount & vbCrLf
                             Errstring = " Click OK to remove line " & OrigPunchCount & ", or CANCEL to leave as is."
                             MESSAGEACTIVE = True

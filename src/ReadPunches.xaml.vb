@@ -42,6 +42,7 @@ Public Class ReadPunches
     Private localFile As String
     Private ThisRecord As String
     Private MyPunchHistory() As String
+    Private CharCount As Integer     ' column count AddToDisplay starts its next line from
 
     Private Timer1 As DispatcherTimer
     Private Timer2 As DispatcherTimer
@@ -152,7 +153,7 @@ Public Class ReadPunches
         BriefList = ""
         For I = 4 To UBound(PUNCHLINES) - 2
             CURRENT_LINE = PUNCHLINES(I)
-            PunchIDS(I - 3) = Left(CURRENT_LINE, 3)
+            PunchIDS(I - 3) = Strings.Left(CURRENT_LINE, 3)
             CURRENT_LINE = Right(CURRENT_LINE, Len(CURRENT_LINE) - 4)
             GetTabDelimitedText()
             PunchValues(I - 3) = BYTE0
@@ -768,7 +769,7 @@ Public Class ReadPunches
                         ReDim Preserve PUNCHLINES(UBound(PUNCHLINES) + 1)
                         PUNCHLINES(UBound(PUNCHLINES)) = CURRENT_LINE
                         LastTime = Right(CURRENT_LINE, 13)
-                        LastDay = Left(LastTime, 4)
+                        LastDay = Strings.Left(LastTime, 4)
                         LastTime = Right(LastTime, 8)
                         ' Once a tag matches, the next time marker reports it. ShowFoundTag makes
                         ' Label5 visible, so later markers don't report again until another match
@@ -921,13 +922,16 @@ Public Class ReadPunches
         localB = "   "
         localC = ""
         columnwidth = 8 'Change if tab is changed
+        ' OnePunchDisplay sets CharCount to -1 so a leading space is not counted; it holds for one line.
+        characterscount = CharCount
+        CharCount = 0
         ' Tabs expand to the next multiple of 8 columns, so "AB" then a tab then "C" becomes "AB",
         ' 6 spaces, "C". The count restarts after each tab because the text is then on a tab stop.
         ' CURRENT_LINE is consumed and replaced by the expanded text.
         Do While Len(CURRENT_LINE) > 0
-            localA = Left(CURRENT_LINE, 1)
+            localA = Strings.Left(CURRENT_LINE, 1)
             If localA = vbTab Then
-                localA = Left("        ", columnwidth - (characterscount Mod columnwidth))
+                localA = Strings.Left("        ", columnwidth - (characterscount Mod columnwidth))
                 characterscount = 0
             Else
                 characterscount = characterscount + 1
@@ -976,7 +980,7 @@ Public Class ReadPunches
             FileClose(WRITEFILENUMBER)
             ' Dropping 13 characters keeps a trailing space, so "12 ABC from Tags.txt" shows as
             ' "12 ABC ".
-            Label6.Content = Left(NEWRAWFILE, Len(NEWRAWFILE) - 13)  'ver 1.93 build 15
+            Label6.Content = Strings.Left(NEWRAWFILE, Len(NEWRAWFILE) - 13)  'ver 1.93 build 15
             ROGAINEIDOBJECT.DoEvents()
             SPEAK("Start")
 
@@ -1004,7 +1008,7 @@ Public Class ReadPunches
             For I = 1 To lastone
                 'work from last linebackward to currentline
                 For J = 2 To UBound(PUNCHHISTORY)
-                    If Val((Left(PUNCHHISTORY(J), 7))) < Val((Left(PUNCHHISTORY(J - 1), 7))) Then
+                    If Val((Strings.Left(PUNCHHISTORY(J), 7))) < Val((Strings.Left(PUNCHHISTORY(J - 1), 7))) Then
                         swap = PUNCHHISTORY(J - 1)
                         PUNCHHISTORY(J - 1) = PUNCHHISTORY(J)
                         PUNCHHISTORY(J) = swap 'starting from the rear, bubbles each line up the stack
@@ -1035,7 +1039,7 @@ Public Class ReadPunches
             For I = 1 To lastone
                 'work from last line backward to currentline
                 For J = 2 To UBound(MyPunchHistory)
-                    If Val((Left(MyPunchHistory(J), 7))) < Val((Left(MyPunchHistory(J - 1), 7))) Then
+                    If Val((Strings.Left(MyPunchHistory(J), 7))) < Val((Strings.Left(MyPunchHistory(J - 1), 7))) Then
                         swap = MyPunchHistory(J - 1)
                         MyPunchHistory(J - 1) = MyPunchHistory(J)
                         MyPunchHistory(J) = swap 'starting from the rear, bubbles each line up the stack
@@ -1061,7 +1065,7 @@ Public Class ReadPunches
         position = InStr(CURRENT_LINE, " from", CompareMethod.Binary)
         ' The 3-letter ID and its space are cut out before " from": "12 ABC from Tags.txt" has "
         ' from" at 7, so Left 3 plus Right 13 gives "12 from Tags.txt".
-        If position Then CURRENT_LINE = Left(CURRENT_LINE, position - 4) & Right(CURRENT_LINE, Len(CURRENT_LINE) - position)
+        If position Then CURRENT_LINE = Strings.Left(CURRENT_LINE, position - 4) & Right(CURRENT_LINE, Len(CURRENT_LINE) - position)
         CharCount = 0
         AddToDisplay()
 
@@ -1105,7 +1109,7 @@ Public Class ReadPunches
         ' toward the length checks. A digit after a letter, or a letter after a digit, rejects the
         ' code at once.
         Do While Len(LOCALTAG)
-            localstring = Left(LOCALTAG, 1)
+            localstring = Strings.Left(LOCALTAG, 1)
             LOCALTAG = Right(LOCALTAG, Len(LOCALTAG) - 1)
             If IsCharNumber(localstring) Then
                 If Not Letters Then
@@ -1203,7 +1207,7 @@ Public Class ReadPunches
             FileOpen(L0, THISFILENAME, OpenMode.Input)
             While Not EOF(L0)
                 CURRENT_LINE = LineInput(L0)
-                If Left(CURRENT_LINE, 8) = "Course #" Then
+                If Strings.Left(CURRENT_LINE, 8) = "Course #" Then
                     StripToTab()
                     StripToTab() 'get course number
                     BYTE2 = BYTE0
@@ -1245,7 +1249,7 @@ Public Class ReadPunches
             'Test for Punches with no brief 
             target = CLng(InStr(BYTE0, " ", CompareMethod.Binary))
             If target Then
-                BYTE1 = Left(BYTE0, target - 1)
+                BYTE1 = Strings.Left(BYTE0, target - 1)
 
                 BYTE0 = Right(BYTE0, Len(BYTE0) - target)
             End If
@@ -1254,7 +1258,7 @@ Public Class ReadPunches
 
             localhold = BYTE0
             target = CLng(InStr(BYTE0, " ", CompareMethod.Binary))
-            If target Then BYTE0 = Left(BYTE0, target - 1)
+            If target Then BYTE0 = Strings.Left(BYTE0, target - 1)
 
             THISFILENAME = PARENTPATH & "\RawPunches\Punch " & BYTE0 & ".txt"
             Found = My.Computer.FileSystem.FileExists(THISFILENAME)
@@ -1304,7 +1308,7 @@ Public Class ReadPunches
                     locallineA = LineInput(L0)
                     ' Only lines starting with a space are tag lines. Case 86 writes each tag with
                     ' a leading space and the Time and "Punch Code" lines without one.
-                    If Left(locallineA, 1) = " " Then BriefedTagList = BriefedTagList & locallineA
+                    If Strings.Left(locallineA, 1) = " " Then BriefedTagList = BriefedTagList & locallineA
 
                 End While
                 FileClose(L0)
@@ -1369,11 +1373,11 @@ Public Class ReadPunches
             Do While Len(BriefedTagList) >= 5
                 'test if team has already been formed
 
-                BYTE1 = Left(BriefedTagList, 5)
+                BYTE1 = Strings.Left(BriefedTagList, 5)
                 BriefedTagList = Right(BriefedTagList, Len(BriefedTagList) - 5)
 
                 For I = 1 To UBound(TeamTagNum)
-                    If Left(TeamTagNum(I), 5) = BYTE1 Then TeamTagNum(I) = ""
+                    If Strings.Left(TeamTagNum(I), 5) = BYTE1 Then TeamTagNum(I) = ""
                     If I = UBound(TeamTagNum) Then Exit For
                 Next
             Loop
@@ -1391,10 +1395,10 @@ Public Class ReadPunches
                         ' Status words are matched after spaces are removed, case-insensitively
                         ' and only near the start of column 7. "transferred To" is searched in the
                         ' whole line, spaces included.
-                        If CLng(InStr(1, Left(BYTE0, 8), "absent", 1)) Then Found = False
-                        If CLng(InStr(1, Left(BYTE0, 10), "withdrawn", 1)) Then Found = False
-                        If CLng(InStr(1, Left(BYTE0, 8), "noshow", 1)) Then Found = False
-                        If CLng(InStr(1, Left(BYTE0, 5), "dns", 1)) Then Found = False
+                        If CLng(InStr(1, Strings.Left(BYTE0, 8), "absent", 1)) Then Found = False
+                        If CLng(InStr(1, Strings.Left(BYTE0, 10), "withdrawn", 1)) Then Found = False
+                        If CLng(InStr(1, Strings.Left(BYTE0, 8), "noshow", 1)) Then Found = False
+                        If CLng(InStr(1, Strings.Left(BYTE0, 5), "dns", 1)) Then Found = False
                         If CLng(InStr(1, CURRENT_LINE, "transferred To", 1)) Then Found = False
                         ' Entries are collected as "tag(column1)," for use in the per-course
                         ' display below.
@@ -1427,7 +1431,7 @@ Public Class ReadPunches
                 BYTE1 = BYTE0
                 target = CLng(InStr(BYTE0, "(", CompareMethod.Binary))
                 If target Then
-                    BYTE0 = Left(BYTE0, target - 1)
+                    BYTE0 = Strings.Left(BYTE0, target - 1)
                     BYTE1 = Right(BYTE1, Len(BYTE1) - target + 1)
                 Else
                     BYTE1 = ""
@@ -1445,7 +1449,7 @@ Public Class ReadPunches
                     target = CLng(InStr(BYTE9, ",", CompareMethod.Binary))
                     If target Then
 
-                        BYTEA = Left(BYTE9, target - 1)
+                        BYTEA = Strings.Left(BYTE9, target - 1)
 
                     End If
                     If BYTEA = BYTE0 Then ' team found.
@@ -1519,15 +1523,15 @@ Public Class ReadPunches
             DISPLAYTIME = (DateAdd(DateInterval.Second, originRecord, PUNCHREFERENCETIME)).ToString
             LastTime = DISPLAYTIME
             locallength = InStr(5, LastTime, " ", vbTextCompare)
-            NextDay = Left(LastTime, locallength - 1)
+            NextDay = Strings.Left(LastTime, locallength - 1)
             NextTime = Right(LastTime, Len(LastTime) - locallength)
         Else
             NextTime = Right(CURRENT_LINE, 13)
-            NextDay = Left(NextTime, 4)
+            NextDay = Strings.Left(NextTime, 4)
             NextTime = Right(NextTime, 8)
         End If
         locallength = InStr(5, LastTime, " ", vbTextCompare)
-        NextDay = Left(LastTime, locallength - 1)
+        NextDay = Strings.Left(LastTime, locallength - 1)
         NextTime = Right(LastTime, Len(LastTime) - locallength)
         Label5.Content = "Punched"
         Label5.Visibility = 0
