@@ -273,7 +273,7 @@ Public Class InitialiseTags
         Exit Sub
 
 ERRORHANDLER:
-        ErrorLogUpdate = "InitialiseTags.Form_Load"
+        SUBMESSAGE = "InitialiseTags.Form_Load"
         ADDtoLOG()
 
         Resume Next
@@ -318,7 +318,7 @@ Rerun:  If MESSAGEACTIVE = True Then
         Me.Close()
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.CloseForm"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.CloseForm"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -353,7 +353,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.CloseForm"
         SUBMESSAGE = "InitialiseTags.Form_Unload"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Form_Unload"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.Form_Unload"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -455,7 +455,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Form_Unload"
         SUBMESSAGE = "InitialiseTags.mnuCombine_Click"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.mnuCombine_Click"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.mnuCombine_Click"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -488,7 +488,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.mnuCombine_Click"
         Exit Sub
 
 ERRORHANDLER:
-        ErrorLogUpdate = "InitialiseTags.mnuHelp_Click"
+        SUBMESSAGE = "InitialiseTags.mnuHelp_Click"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -590,7 +590,7 @@ ERRORHANDLER:
         SUBMESSAGE = "InitialiseTags.mnuRemove_Click"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.mnuRemove_Click"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.mnuRemove_Click"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -612,7 +612,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.mnuRemove_Click"
         SUBMESSAGE = "InitialiseTags.Option1_Click"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Option1_Click"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.Option1_Click"
         ADDtoLOG()
         Resume Next
 
@@ -631,7 +631,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Option1_Click"
         SUBMESSAGE = "InitialiseTags.Option2_Click"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Option2_Click"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.Option2_Click"
         ADDtoLOG()
         Resume Next
 
@@ -650,7 +650,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Option2_Click"
         SUBMESSAGE = "InitialiseTags.Option3_Click"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Option3_Click"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.Option3_Click"
         ADDtoLOG()
         Resume Next
 
@@ -668,7 +668,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Option3_Click"
         Exit Sub
 
 ERRORHANDLER:
-        ErrorLogUpdate = "InitialiseTags.Option4_Click "
+        SUBMESSAGE = "InitialiseTags.Option4_Click "
         ADDtoLOG()
         Resume Next
 
@@ -749,7 +749,7 @@ ERRORHANDLER:
         Exit Sub
 
 ERRORHANDLER:
-        ErrorLogUpdate = "InitialiseTags.Timer1_Timer "
+        SUBMESSAGE = "InitialiseTags.Timer1_Timer "
         ADDtoLOG()
         Resume Next
 
@@ -813,7 +813,7 @@ ERRORHANDLER:
         SUBMESSAGE = "InitialiseTags.Text8_LostFocus"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Text8_LostFocus"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.Text8_LostFocus"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -854,7 +854,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Text8_LostFocus"
         SUBMESSAGE = "InitialiseTags.Synchronise"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Synchronise"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.Synchronise"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -880,7 +880,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Synchronise"
         SUBMESSAGE = "InitialiseTags.RXInterrupt"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.TXRxInterrupt"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.TXRxInterrupt"
         ADDtoLOG()
         Resume Next
 
@@ -928,7 +928,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.TXRxInterrupt"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
 
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.Text8_Double"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.Text8_Double"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -985,7 +985,7 @@ REPROCESS:      ' sometimes the code returns here if the STATECOUNTER must be in
         SUBMESSAGE = "InitialiseTags.ProcessBuffer"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.ProcessBuffer"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.ProcessBuffer"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -1385,7 +1385,7 @@ NEXT14:
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
 ERRORHANDLER:
-        ErrorLogUpdate = "InitialiseTags.TagConnected"
+        SUBMESSAGE = "InitialiseTags.TagConnected"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -1408,7 +1408,7 @@ ERRORHANDLER:
         SUBMESSAGE = "InitialiseTags.LoadTagCourse"
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
-ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.LoadTagCourse"
+ERRORHANDLER: SUBMESSAGE = "InitialiseTags.LoadTagCourse"
         ADDtoLOG()
         Resume Next
 
@@ -1444,7 +1444,7 @@ ERRORHANDLER: ErrorLogUpdate = "InitialiseTags.LoadTagCourse"
         Exit Sub
 
 ERRORHANDLER:
-        ErrorLogUpdate = "InitialiseTags.AddToTagLog"
+        SUBMESSAGE = "InitialiseTags.AddToTagLog"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -1490,7 +1490,7 @@ ERRORHANDLER:
         Exit Sub
 
 ERRORHANDLER:
-        ErrorLogUpdate = "InitialiseTags.LoadHelpText"
+        SUBMESSAGE = "InitialiseTags.LoadHelpText"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -1523,7 +1523,7 @@ ERRORHANDLER:
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
 ERRORHANDLER:
-        ErrorLogUpdate = "InitialiseTags.Text8_Click"
+        SUBMESSAGE = "InitialiseTags.Text8_Click"
         ADDtoLOG()
         Resume Next
     End Sub
@@ -1544,7 +1544,7 @@ ERRORHANDLER:
         If Err.Number <> 0 Then ADDtoLOG()
         Exit Sub
 ERRORHANDLER:
-        ErrorLogUpdate = "InitialiseTags.Text8_Char"
+        SUBMESSAGE = "InitialiseTags.Text8_Char"
         ADDtoLOG()
         Resume Next
     End Sub
