@@ -15,7 +15,7 @@ Partial Public Class EventSetup
         CloseMyOpenForms()
 
         ' Setup goes on only while QuitButton is True after the other windows are closed.
-        If QuitButton = False Then Exit Sub Else QuitButton = True
+        If RogaineID.QuitButton = False Then Exit Sub Else RogaineID.QuitButton = True
 
         ' EXIT COURSE SETUP MODE
         If ClickCOURSEHot = True Then ExitCOURSEsetup()
@@ -83,20 +83,20 @@ Partial Public Class EventSetup
                         ' Characters 1, 2 and 3 of that line drive Check2, Check13 and Check4.
                         ' Only "1" checks a box, and Val of any other character gives 0. For
                         ' example, "101" checks Check2 and Check4 and clears Check13.
-                        CheckValue = Val(Left(CURRENT_LINE, 1))
+                        CheckValue = Val(Strings.Left(CURRENT_LINE, 1))
                         If CheckValue = 1 Then
                             Check2.IsChecked = True
                         Else
                             Check2.IsChecked = False
                         End If
-                        CheckValue = Val(Right(Left(CURRENT_LINE, 2), 1))
+                        CheckValue = Val(Right(Strings.Left(CURRENT_LINE, 2), 1))
                         If CheckValue = 1 Then
                             Check13.IsChecked = True
                         Else
                             Check13.IsChecked = False
                         End If
 
-                        CheckValue = Val(Right(Left(CURRENT_LINE, 3), 1))
+                        CheckValue = Val(Right(Strings.Left(CURRENT_LINE, 3), 1))
                         If CheckValue = 1 Then
                             Check4.IsChecked = True
                         Else
@@ -211,7 +211,7 @@ PastFinish:
 
         If ErrorTrap Then On Error Resume Next
         CloseMyOpenForms()
-        If QuitButton = False Then Exit Sub
+        If RogaineID.QuitButton = False Then Exit Sub
 
         SavedText1 = RefTimeLabel.Content.ToString
         ClickCOURSEHot = True
@@ -354,20 +354,20 @@ PastFinish:
                 If UBound(PUNCHORIGINAL) >= 4 Then
                     RefTimeLabel.Content = " " & PUNCHORIGINAL(1)
                     CURRENT_LINE = PUNCHORIGINAL(4)
-                    CheckValue = Val(Left(CURRENT_LINE, 1))
+                    CheckValue = Val(Strings.Left(CURRENT_LINE, 1))
                     If CheckValue = 1 Then
                         Check2.IsChecked = True
 
                     Else
                         Check2.IsChecked = False
                     End If
-                    CheckValue = Val(Right(Left(CURRENT_LINE, 2), 1))
+                    CheckValue = Val(Right(Strings.Left(CURRENT_LINE, 2), 1))
                     If CheckValue = 1 Then
                         Check13.IsChecked = True
                     Else
                         Check13.IsChecked = False
                     End If
-                    CheckValue = Val(Right(Left(CURRENT_LINE, 3), 1))
+                    CheckValue = Val(Right(Strings.Left(CURRENT_LINE, 3), 1))
                     If CheckValue = 1 Then
                         Check4.IsChecked = True
                     Else
@@ -435,7 +435,7 @@ PastFinish:
 
         If ErrorTrap Then On Error Resume Next
         CloseMyOpenForms()
-        If QuitButton = False Then Exit Sub
+        If RogaineID.QuitButton = False Then Exit Sub
 
         SavedText1 = RefTimeLabel.Content.ToString
 
@@ -509,7 +509,7 @@ PastFinish:
         If FormJustLoaded = False Then Exit Sub
 
         CloseMyOpenForms()
-        If QuitButton = False Then Exit Sub
+        If RogaineID.QuitButton = False Then Exit Sub
 
         ' The error trap is set only after CloseMyOpenForms, so errors raised there are not passed
         ' over.
@@ -578,7 +578,7 @@ PastFinish:
 
     Private Sub ClickSPREADSHEET_Click()
         CloseMyOpenForms()
-        If QuitButton = False Then Exit Sub
+        If RogaineID.QuitButton = False Then Exit Sub
 
         If ErrorTrap Then On Error Resume Next
         Dim I As Integer

@@ -13,7 +13,7 @@ Partial Public Class EventSetup
     ''' </summary>
     Private Sub ExitCOURSEsetup()
         If ERRORTRAP Then On Error Resume Next
-        QuitButton = True
+        RogaineID.QuitButton = True
         HasCourseChanged()
         Dim oldcurrentcourse As String
         Dim oldselectedcourse As String
@@ -49,7 +49,7 @@ Partial Public Class EventSetup
                 Case Else
                     List3Flag = False
                     List3.SelectedIndex = LastListIndex
-                    QuitButton = False
+                    RogaineID.QuitButton = False
                     Exit Sub
             End Select
         End If
@@ -406,7 +406,7 @@ Partial Public Class EventSetup
         Me.Height = formheight + TitleHeight
         Me.Width = formwidth
         MyRatio = formheight / formwidth
-        OpenForm = Me.Name
+        RogaineID.OpenForm = Me.Name
         CALLINGFORM = Me
         StartHeight = formheight
         ClickSPREADSHEET.ToolTip = "Allows you to choose columns in your spreadsheet for team information." & vbCrLf &
@@ -479,8 +479,8 @@ Partial Public Class EventSetup
             STARTTIMEKNOWN = True
             ' Stored times may end in "a.m." or "p.m."; these become AM and PM before CDate parses
             ' the line.
-            If Right(CURRENT_LINE, 4) = "a.m." Then CURRENT_LINE = Left(CURRENT_LINE, Len(CURRENT_LINE) - 4) & "AM"
-            If Right(CURRENT_LINE, 4) = "p.m." Then CURRENT_LINE = Left(CURRENT_LINE, Len(CURRENT_LINE) - 4) & "PM"
+            If Right(CURRENT_LINE, 4) = "a.m." Then CURRENT_LINE = Strings.Left(CURRENT_LINE, Len(CURRENT_LINE) - 4) & "AM"
+            If Right(CURRENT_LINE, 4) = "p.m." Then CURRENT_LINE = Strings.Left(CURRENT_LINE, Len(CURRENT_LINE) - 4) & "PM"
             ' An empty line keeps the fallback reference time.
             If CURRENT_LINE <> "" Then PUNCHREFERENCETIME = CDate(CURRENT_LINE)
             EVENTSTARTTIME = PUNCHREFERENCETIME
@@ -517,7 +517,7 @@ Partial Public Class EventSetup
         LineMaxLength = 0
         LastListIndex = 0
         TotalPath = ""
-        QuitButton = True
+        RogaineID.QuitButton = True
         ReDim List2Shadow(0)
         FormJustLoaded = True
         Me.Width = Me.Width * SCREENMAG

@@ -75,64 +75,6 @@ Partial Public Class EventSetup
 
     Dim List2Shadow() As String
 
-    Friend WithEvents WPFEventSetup As EventSetup
-    Friend WithEvents MainGrid As System.Windows.Controls.Grid
-    Friend WithEvents BackCanvas As System.Windows.Controls.Canvas
-    Friend WithEvents menu As System.Windows.Controls.Menu
-    Friend WithEvents MnuGeneral As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSpecific As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuReview As System.Windows.Controls.MenuItem
-    Friend WithEvents Label9 As System.Windows.Controls.Canvas
-    Friend WithEvents textBlock As System.Windows.Controls.TextBlock
-    Friend WithEvents Rect12 As System.Windows.Shapes.Rectangle
-    Friend WithEvents ClickREF As System.Windows.Controls.Label
-    Friend WithEvents Rect13 As System.Windows.Shapes.Rectangle
-    Friend WithEvents ClickCOURSE As System.Windows.Controls.Label
-    Friend WithEvents Rect14 As System.Windows.Shapes.Rectangle
-    Friend WithEvents ClickCOMPETITORS As System.Windows.Controls.Label
-    Friend WithEvents Rect15 As System.Windows.Shapes.Rectangle
-    Friend WithEvents ClickPUNCH As System.Windows.Controls.Label
-    Friend WithEvents Rect16 As System.Windows.Shapes.Rectangle
-    Friend WithEvents ClickSPREADSHEET As System.Windows.Controls.Label
-    Friend WithEvents Label3 As System.Windows.Controls.Label
-    Friend WithEvents Frame14 As System.Windows.Controls.Frame
-    Friend WithEvents label204 As System.Windows.Controls.Label
-    Friend WithEvents Frame5 As System.Windows.Controls.Frame
-    Friend WithEvents label209 As System.Windows.Controls.Label
-    Friend WithEvents Frame3Text As System.Windows.Controls.Label
-    Friend WithEvents DTPicker2text As System.Windows.Controls.TextBox
-    Friend WithEvents Command2 As System.Windows.Controls.Button
-    Friend WithEvents Command3 As System.Windows.Controls.Button
-    Friend WithEvents Command4 As System.Windows.Controls.Button
-    Friend WithEvents Command5 As System.Windows.Controls.Button
-    Friend WithEvents label206 As System.Windows.Controls.Label
-    Friend WithEvents Label13 As System.Windows.Controls.Label
-    Friend WithEvents Label14 As System.Windows.Controls.Label
-    Friend WithEvents TextHours As System.Windows.Controls.TextBox
-    Friend WithEvents TextMinutes As System.Windows.Controls.TextBox
-    Friend WithEvents Button1 As System.Windows.Controls.Button
-    Friend WithEvents Button2 As System.Windows.Controls.Button
-    Friend WithEvents Button3 As System.Windows.Controls.Button
-    Friend WithEvents Button4 As System.Windows.Controls.Button
-    Friend WithEvents Frame4 As System.Windows.Controls.Frame
-    Friend WithEvents Frame4Text As System.Windows.Controls.Label
-    Friend WithEvents textBlock1 As System.Windows.Controls.TextBlock
-    Friend WithEvents Check2 As System.Windows.Controls.CheckBox
-    Friend WithEvents textBlock2 As System.Windows.Controls.TextBlock
-    Friend WithEvents Check13 As System.Windows.Controls.CheckBox
-    Friend WithEvents textBlock3 As System.Windows.Controls.TextBlock
-    Friend WithEvents Check4 As System.Windows.Controls.CheckBox
-    Friend WithEvents Frame13 As System.Windows.Controls.Frame
-    Friend WithEvents label201 As System.Windows.Controls.Label
-    Friend WithEvents Label18 As System.Windows.Controls.Label
-    Friend WithEvents Text_12 As System.Windows.Controls.TextBox
-    Friend WithEvents Text_13 As System.Windows.Controls.TextBox
-    Friend WithEvents Text_14 As System.Windows.Controls.TextBox
-    Friend WithEvents Text_15 As System.Windows.Controls.TextBox
-    Friend WithEvents Text17 As System.Windows.Controls.TextBox
-    Friend WithEvents Text6 As System.Windows.Controls.TextBox
-    Friend WithEvents Help As System.Windows.Controls.TextBox
-
     ''' <summary>
     ''' This is set true only after a picker has been shown from this window, and cleared by
     ''' HideDatePick and DateWindowKilled.

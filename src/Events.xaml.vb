@@ -37,14 +37,6 @@ Partial Public Class EventSetup
 	Dim DateText As String
 	Dim dy As String
 
-	Friend WithEvents List3 As System.Windows.Controls.ListBox
-
-	Friend WithEvents RefTimeLabel As System.Windows.Controls.Label
-
-	Friend WithEvents Frame3 As System.Windows.Controls.Canvas
-
-	Friend WithEvents Frame2 As System.Windows.Controls.Canvas
-
 	Private Sub Check3_Click() 'LImits enable only if required
 		If ERRORTRAP Then On Error Resume Next
 
