@@ -111,7 +111,12 @@ TrapError:
         Frame2.Visibility = Visibility.Visible
     End Sub
 
-    Private Sub Text1_KeyPress(KeyAscii As Integer)
+    Private Sub Text1_KeyPressHandler(sender As Object, e As Input.TextCompositionEventArgs) Handles Text1.PreviewTextInput
+        Dim KeyAscii As Integer = AscW(e.Text)
+        Text1_KeyPress(KeyAscii)
+        e.Handled = (KeyAscii = 0)
+    End Sub
+    Private Sub Text1_KeyPress(ByRef KeyAscii As Integer)
         If ERRORTRAP Then On Error GoTo TrapError
         If (KeyAscii < Asc("0") Or KeyAscii > Asc("9")) And KeyAscii <> 8 Then
             KeyAscii = 0
@@ -125,7 +130,12 @@ TrapError:
         End If
     End Sub
 
-    Private Sub Text2_KeyPress(KeyAscii As Integer)
+    Private Sub Text2_KeyPressHandler(sender As Object, e As Input.TextCompositionEventArgs) Handles Text2.PreviewTextInput
+        Dim KeyAscii As Integer = AscW(e.Text)
+        Text2_KeyPress(KeyAscii)
+        e.Handled = (KeyAscii = 0)
+    End Sub
+    Private Sub Text2_KeyPress(ByRef KeyAscii As Integer)
         If ERRORTRAP Then On Error GoTo TrapError
         If (KeyAscii < Asc("0") Or KeyAscii > Asc("9")) And KeyAscii <> 8 Then
             KeyAscii = 0

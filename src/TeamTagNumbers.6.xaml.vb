@@ -3,8 +3,6 @@ Imports System.IO
 Partial Public Class TeamTagNumbers
     Inherits System.Windows.Window
 
-    Private _contentLoaded As Boolean
-
     Private Sub Check4Changes() 'this sub is used to detect any changes made to the TagFile
         'NB it compares the array 'TAGGFILE' with the array 'ORIGTAGFILE' which was set when the file was first openned
         'It does not include any End-of-file "padding" lines

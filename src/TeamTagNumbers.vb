@@ -6,17 +6,6 @@ Imports System.Windows.Media
 Partial Public Class TeamTagNumbers
     Inherits System.Windows.Window
 
-    Friend WithEvents MnuTagsDirect As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuMANUAL As System.Windows.Controls.MenuItem
-    Friend WithEvents Label1 As System.Windows.Controls.TextBlock
-    Friend WithEvents Text5 As System.Windows.Controls.TextBox
-    Friend WithEvents Text1 As System.Windows.Controls.TextBox
-    Friend WithEvents Text2 As System.Windows.Controls.TextBox
-    Friend WithEvents Text3 As System.Windows.Controls.TextBox
-    Friend WithEvents VScroll1 As System.Windows.Controls.Primitives.ScrollBar
-    Friend WithEvents Text4 As System.Windows.Controls.TextBox
-    Friend WithEvents Command4 As System.Windows.Controls.Button
-
     Public TeamTagNumsChanged As Boolean
     Dim Reply As Integer
 

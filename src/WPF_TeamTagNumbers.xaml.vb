@@ -121,7 +121,7 @@ Partial Public Class TeamTagNumbers
 
             Case 40
                 ' Any reply not starting with 5A ends the sequence at state 200.
-                If Left(Trim(CURRENT_LINE), 2) <> "5A" Then STATECOUNTER = 200
+                If Strings.Left(Trim(CURRENT_LINE), 2) <> "5A" Then STATECOUNTER = 200
                 If STATECOUNTER = 200 Then Exit Sub
                 STATECOUNTER = 140
                 DONEXTINLOOP = True
@@ -307,7 +307,7 @@ Partial Public Class TeamTagNumbers
                 ' The first line is skipped as a header. Rows starting with TOTAL are left out,
                 ' and a blank first field shows as "(none)".
                 If NoOfLines > 0 Then
-                    If UCase(Left(BYTE0, 5)) <> "TOTAL" Then
+                    If UCase(Strings.Left(BYTE0, 5)) <> "TOTAL" Then
                         List2.Items.Add(BYTE0)
                         ReDim Preserve CourseFile(0 To UBound(CourseFile) + 1)
                         CourseFile(UBound(CourseFile)) = BYTE0
@@ -375,8 +375,8 @@ Partial Public Class TeamTagNumbers
         ReadEventReference()
         If FILEOPENED Then
             ' Turns "a.m."/"p.m." into AM/PM before the string is assigned to a Date.
-            If Right(CURRENT_LINE, 4) = "a.m." Then CURRENT_LINE = Left(CURRENT_LINE, Len(CURRENT_LINE) - 4) & "AM"
-            If Right(CURRENT_LINE, 4) = "p.m." Then CURRENT_LINE = Left(CURRENT_LINE, Len(CURRENT_LINE) - 4) & "PM"
+            If Right(CURRENT_LINE, 4) = "a.m." Then CURRENT_LINE = Strings.Left(CURRENT_LINE, Len(CURRENT_LINE) - 4) & "AM"
+            If Right(CURRENT_LINE, 4) = "p.m." Then CURRENT_LINE = Strings.Left(CURRENT_LINE, Len(CURRENT_LINE) - 4) & "PM"
             If CURRENT_LINE <> "" Then TAGREFERENCETIME = CURRENT_LINE
             If TIMESHIFT <> 0 Then
                 TAGREFERENCETIME = DateAdd(DateInterval.Second, TIMESHIFT, TAGREFERENCETIME)
@@ -423,7 +423,7 @@ Partial Public Class TeamTagNumbers
             ' The team number is padded with underscores or cut to 7 characters, then a space and
             ' the 4-character tag follow. Team "12" with tag "XY" gives "12_____ AAXY.raw", and an
             ' empty team gives "_______ AAXY.raw".
-            NewNumber = Left((TAGTEAMNUMBER & "_______"), 7)
+            NewNumber = Strings.Left((TAGTEAMNUMBER & "_______"), 7)
             D = Right((NewNumber & " "), 8) & C
         End If
         THISFILENAME = PARENTPATH & "\RawTags\" & D & ".raw"
