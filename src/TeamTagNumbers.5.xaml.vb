@@ -223,6 +223,10 @@ Partial Public Class TeamTagNumbers
 
     End Sub
 
+    Private Sub Text1_GotFocusHandler() Handles Text1.GotFocus
+        Text1_GotFocus()
+    End Sub
+
     Private Sub Text1_GotFocus()
 
         List1.Visibility = 1
