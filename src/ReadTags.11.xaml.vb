@@ -235,19 +235,19 @@ Partial Public Class ReadTags
                 ' The block counts are characters 4 to 14 of the first 26. With spaces removed
                 ' they give 8 hex digits: the first four go to ValidTagCount and the last four to
                 ' SearchTagCount. For example, "00 05 00 03" gives 5 and 3.
-                CURRENT_LINE = Left(CURRENT_LINE, 26)
+                CURRENT_LINE = Strings.Left(CURRENT_LINE, 26)
                 If Right(CURRENT_LINE, 11) = "5A CB BC A5" Then
                     STATECOUNTER = 23
                     ' Each reply is stripped of spaces and cut to 32 hex characters, then split
                     ' into 4-character search entries, so one reply holds up to eight. The loop
                     ' stops once SearchTagCount entries are stored, even if the line has more.
-                    BlockCountString = Left(CURRENT_LINE, 14)
+                    BlockCountString = Strings.Left(CURRENT_LINE, 14)
                     BlockCountString = Right(BlockCountString, 11)
                     ' Tag entries are 8 hex characters each, so one 32-character reply holds four.
                     ' ScannerCount was reset to 0 before "TE0000", so the count starts again for
                     ' this block.
                     BlockCountString = Replace(BlockCountString, " ", "", 1, -1, vbTextCompare)
-                    ValidTagCount = Val("&H" & Left(BlockCountString, 4))
+                    ValidTagCount = Val("&H" & Strings.Left(BlockCountString, 4))
                     BlockCountString = Right(BlockCountString, 4)
                     SearchTagCount = Val("&H" & BlockCountString)
                     ' Counts above 1980 tags or 128 searches are treated as 0, so unwritten memory
@@ -285,13 +285,13 @@ Partial Public Class ReadTags
 
                 CURRENT_LINE = Replace(CURRENT_LINE, " ", "")
                 CURRENT_LINE = Right(CURRENT_LINE, 34)
-                CURRENT_LINE = Left(CURRENT_LINE, 32)
+                CURRENT_LINE = Strings.Left(CURRENT_LINE, 32)
                 Do
                     ScannerCount = ScannerCount + 1
 
                     If ScannerCount > SearchTagCount Then Exit Do
 
-                    temp_line = Left(CURRENT_LINE, 4)
+                    temp_line = Strings.Left(CURRENT_LINE, 4)
                     CURRENT_LINE = Right(CURRENT_LINE, Len(CURRENT_LINE) - 4)
                     ReDim Preserve SearchListInScanner(UBound(SearchListInScanner) + 1)
                     SearchListInScanner(UBound(SearchListInScanner)) = temp_line
@@ -321,13 +321,13 @@ Partial Public Class ReadTags
             Case 224
                 CURRENT_LINE = Replace(CURRENT_LINE, " ", "")
                 CURRENT_LINE = Right(CURRENT_LINE, 34)
-                CURRENT_LINE = Left(CURRENT_LINE, 32)
+                CURRENT_LINE = Strings.Left(CURRENT_LINE, 32)
                 '  8 datalines per Tags
                 '  =====================================================
                 Do
                     ScannerCount = ScannerCount + 1
                     If ScannerCount > SearchTagCount Then Exit Do
-                    temp_line = Left(CURRENT_LINE, 8)
+                    temp_line = Strings.Left(CURRENT_LINE, 8)
                     CURRENT_LINE = Right(CURRENT_LINE, Len(CURRENT_LINE) - 8)
                     ReDim Preserve TagsInScanner(UBound(TagsInScanner) + 1)
                     TagsInScanner(UBound(TagsInScanner)) = temp_line
@@ -368,7 +368,7 @@ Partial Public Class ReadTags
                 SendLineLF()
                 Exit Sub
             Case 25
-                CURRENT_LINE = Left(CURRENT_LINE, 26)
+                CURRENT_LINE = Strings.Left(CURRENT_LINE, 26)
                 CURRENT_LINE = Right(CURRENT_LINE, 11)
                 ' The scanner must give the expected reply before programming starts. Any other
                 ' reply clears ScannerFound and restarts at state 10.
@@ -546,7 +546,7 @@ Partial Public Class ReadTags
                     OUTPUT_LINE = "TF"
                     SendLineLF()
                 Else
-                    VistaString = Left(TagRecordCountLine, 8)
+                    VistaString = Strings.Left(TagRecordCountLine, 8)
                     TagRecordCountLine = Right(TagRecordCountLine, Len(TagRecordCountLine) - 8)
                     OUTPUT_LINE = "T6" & E2ROMADDRESS & VistaString
                     If DelayedRead Then
@@ -577,7 +577,7 @@ Partial Public Class ReadTags
                         Strip1Tab()
                         BYTE3 = BYTE0
                         If BYTE3 = "" Then BYTE3 = "0"
-                        If Text3.Text = Left(VistaString, 4) Then
+                        If Text3.Text = Strings.Left(VistaString, 4) Then
                             ThisCourse = BYTE3
                             Exit For
                         End If
@@ -594,7 +594,7 @@ Partial Public Class ReadTags
                     TEMPCONDENSED = TAGIDALPHA
                     TAGTEAMNUMBER = ""
                     For I = 1 To UBound(TAGTEAMLIST)
-                        If Left(TAGTEAMLIST(I), 4) = TEMPCONDENSED Then
+                        If Strings.Left(TAGTEAMLIST(I), 4) = TEMPCONDENSED Then
                             CURRENT_LINE = TAGTEAMLIST(I)
                             GetTabDelimitedText()
                             Strip1Tab()
@@ -614,7 +614,7 @@ Partial Public Class ReadTags
                         Label12.Visibility = Visibility.Visible
                         ' The team number is padded or cut to 7 characters. For example, "42"
                         ' shows as "42_____".
-                        Label12.Content = Left(TAGTEAMNUMBER & "________", 7) & " " & TAGIDALPHA
+                        Label12.Content = Strings.Left(TAGTEAMNUMBER & "________", 7) & " " & TAGIDALPHA
                     End If
                     I = 1
                     STATECOUNTER = 80
@@ -631,14 +631,14 @@ Partial Public Class ReadTags
                 TAGFILE(1) = CURRENT_LINE & vbTab
                 ' The ID is rebuilt from characters 9 to 16 of the dump header by dropping the
                 ' separators. For example, "12 34 56" becomes "123456".
-                BYTE8 = Left(TAGFILE(1), 16)
+                BYTE8 = Strings.Left(TAGFILE(1), 16)
                 BYTE9 = Right(BYTE8, 8)
-                TEMPCONDENSED = Left(BYTE9, 2) & Left(Right(BYTE9, 5), 2) & Right(BYTE9, 2)
+                TEMPCONDENSED = Strings.Left(BYTE9, 2) & Strings.Left(Right(BYTE9, 5), 2) & Right(BYTE9, 2)
                 TEMPCONDENSED = Dec2Alpha(Hex2Dec(TEMPCONDENSED))
                 TAGTEAMNUMBER = ""
 
                 For I = 1 To UBound(TAGTEAMLIST)
-                    If Left(TAGTEAMLIST(I), 4) = TEMPCONDENSED Then
+                    If Strings.Left(TAGTEAMLIST(I), 4) = TEMPCONDENSED Then
                         CURRENT_LINE = TAGTEAMLIST(I)
                         GetTabDelimitedText()
                         Strip1Tab()
@@ -654,7 +654,7 @@ Partial Public Class ReadTags
                 End If
                 If Frame3.Visibility = Visibility.Hidden Then
                     Label12.Visibility = Visibility.Visible
-                    Label12.Content = Left(TAGTEAMNUMBER & "________", 7) & " " & TEMPCONDENSED
+                    Label12.Content = Strings.Left(TAGTEAMNUMBER & "________", 7) & " " & TEMPCONDENSED
                 End If
 
                 ' TAGFILE(1) is the header, and state 90 stores at I - 1, so the first dump line
@@ -672,7 +672,7 @@ Partial Public Class ReadTags
                 RECORDLINE = RECORDLINE & DATALINE
                 ' A buffer of exactly 32 characters that starts with ten zeros has its first
                 ' 10-character record dropped, leaving 22 characters.
-                If Left(RECORDLINE, 10) = "0000000000" And Len(RECORDLINE) = 32 Then
+                If Strings.Left(RECORDLINE, 10) = "0000000000" And Len(RECORDLINE) = 32 Then
                     RECORDLINE = Right(RECORDLINE, 22)
                 End If
 
@@ -701,7 +701,7 @@ Partial Public Class ReadTags
                     Exit Select
                 End If
 
-                ONETAGRECORD = Left(RECORDLINE, 10)
+                ONETAGRECORD = Strings.Left(RECORDLINE, 10)
                 RECORDLINE = Right(RECORDLINE, Len(RECORDLINE) - 10)
                 OneTagRecord2TAGFILE()
                 I = I + 1
@@ -734,7 +734,7 @@ Partial Public Class ReadTags
                     ReDim Preserve TAGFILE(UBound(TAGFILE) + 1)
                     ' The first 4 hex characters of the line become the last 3 characters of their
                     ' alpha form, and the rest of the line is kept.
-                    CURRENT_LINE = " " & Right(Dec2Alpha(Hex2Dec(Left(CURRENT_LINE, 4))), 3) & Right(CURRENT_LINE, Len(CURRENT_LINE) - 4)
+                    CURRENT_LINE = " " & Right(Dec2Alpha(Hex2Dec(Strings.Left(CURRENT_LINE, 4))), 3) & Right(CURRENT_LINE, Len(CURRENT_LINE) - 4)
                     TAGFILE(I - 1) = CURRENT_LINE
                     I = I + 1
                     Label1.Text = "  Line " & Str(I)
@@ -783,7 +783,7 @@ Partial Public Class ReadTags
                             List1.SelectedItems.Add(List1.Items(pointertest))
                             regd = True
                             If EASYTUTORIAL = True Then
-                                CONDENSED = Left(VistaString, Len(VistaString) - 4)
+                                CONDENSED = Strings.Left(VistaString, Len(VistaString) - 4)
                             End If
                         End If
                     End If
@@ -838,7 +838,7 @@ Partial Public Class ReadTags
                                 NewValue = ELAPSEDTIME
                             End If
 
-                            SinceFinish = DateDiff(DateInterval.Second, LASTFINISH, Now)
+                            SinceFinish = DateDiff(DateInterval.Second, CDate(LASTFINISH), Now)
                             ' The tag is flagged when more than 900 seconds have passed since
                             ' LASTFINISH and more than 7200 seconds remain. For example, with a
                             ' 21600 s duration and 10800 s on course, 10800 remain, so the tag is
@@ -890,7 +890,7 @@ Partial Public Class ReadTags
                                         If CommaPosition = 0 Then
                                             Exit Do
                                         End If
-                                        SHORTCONDENSED = Left(VistaString, CommaPosition - 1)
+                                        SHORTCONDENSED = Strings.Left(VistaString, CommaPosition - 1)
                                         CONDENSED = SHORTCONDENSED
                                         VistaString = Right(VistaString, Len(VistaString) - CommaPosition)
 
@@ -939,11 +939,11 @@ Partial Public Class ReadTags
 
                             TemporaryID = Dec2Hex(Val(RECORDTEXT).ToString)
                             BYTE2 = Right(TemporaryID, 2)
-                            BYTE4 = Left(Right(TemporaryID, 4), 2)
+                            BYTE4 = Strings.Left(Right(TemporaryID, 4), 2)
                             ' For CHAIN courses, erasure happens only when the last field before
                             ' one starting with "=" in this course's CourseInfo line equals
                             ' CURRENTCOURSE.
-                            If UCase(Left(ThisCourse, 5)) = "CHAIN" Then
+                            If UCase(Strings.Left(ThisCourse, 5)) = "CHAIN" Then
                                 regd = False
                                 For I = 1 To UBound(CourseInfo)
                                     CURRENT_LINE = CourseInfo(I)
@@ -956,7 +956,7 @@ Partial Public Class ReadTags
                                         Do
                                             BYTE3 = BYTE0
                                             Strip1Tab()
-                                        Loop Until BYTE0 = "" Or Left(BYTE0, 1) = "="
+                                        Loop Until BYTE0 = "" Or Strings.Left(BYTE0, 1) = "="
                                         If BYTE3 = CURRENTCOURSE Then
                                             regd = True
                                         End If
@@ -993,7 +993,7 @@ Partial Public Class ReadTags
                                 '         Because tags are erased, only erase them when the final result is obtained.
                                 STATECOUNTER = 140
                                 DONEXTINLOOP = False
-                                BYTE1 = Left(Right(TemporaryID, 4), 2)
+                                BYTE1 = Strings.Left(Right(TemporaryID, 4), 2)
                                 ' This writes the current record count to 07B0 and is sent only
                                 ' after scoring is saved. State 40 reads that address back when
                                 ' the live count is zero. BYTE1 and BYTE2 are the high and low

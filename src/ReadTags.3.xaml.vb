@@ -209,9 +209,9 @@ PROC_ERR:
 
 
         Form_Load()
-        DoEvents()
+        RogaineID.DoEvents()
         Form_Activate()
-        DoEvents()
+        RogaineID.DoEvents()
 
 
     End Sub
@@ -291,7 +291,7 @@ PROC_ERR:
 
             If DebugRawTagFile <> "" Then
                 DebugScoreTag()
-                DoEvents()
+                RogaineID.DoEvents()
             End If
             If HaltDebug Then Exit For
 
@@ -718,7 +718,7 @@ PROC_ERR:
 
             ' ScoreAll ticks Check2 and runs its handler, so every listed tag is rescored right
             ' after expanding.
-            If ScoreAll Then DoEvents() : Check2.IsChecked = True : Call Check2_MouseUp() : DoEvents()
+            If ScoreAll Then RogaineID.DoEvents() : Check2.IsChecked = True : Call Check2_MouseUp() : RogaineID.DoEvents()
 
             If DISPLAYOBJECT IsNot Nothing Then DISPLAYOBJECT.MouseEnabled = True ' Re-Enable Clicking START
 

@@ -18,6 +18,10 @@ Partial Public Class ReadTags
         ''' throws. ReDim Preserve keeps the existing NetDiff entries when the array grows.
         ''' </summary>
         Public FilesOnNet() As NetDiff
+        Public FileName As String
+        Public CompName As String
+        Public SiteNumber As String
+        Public COURSENUM As String
     End Structure
 
     Private Structure RawFileIndex
@@ -38,6 +42,8 @@ Partial Public Class ReadTags
         ''' This defaults to False, so an entry reads as different until something sets it.
         ''' </summary>
         Public Same As Boolean
+        Public name As String
+        Public time As String
     End Structure
 
 

@@ -18,7 +18,7 @@ Partial Public Class ReadTags
         InsertedLine = ","
         ManualBriefWarning = False
         Me.Cursor = Cursors.Wait
-        Call DoEvents()
+        Call RogaineID.DoEvents()
         HideSaveButton()
         Command10.Visibility = Windows.Visibility.Hidden
         ComboON = False
@@ -265,7 +265,7 @@ Exit_Sub:
         CONDENSED = SHORTCONDENSED
         If ScrollRescoring = False Then
             Label3.Content = CONDENSED
-            Call DoEvents()
+            Call RogaineID.DoEvents()
         End If
         Me.MnuInsertBrief.IsEnabled = True
         Me.MnuInsertBrief.IsChecked = False
@@ -332,7 +332,7 @@ Exit_Sub:
                 CONDENSED = SHORTCONDENSED
                 X = Right(X, Len(X) - icount)
                 Label3.Content = CONDENSED
-                Call DoEvents()
+                Call RogaineID.DoEvents()
                 Me.MnuInsertBrief.IsEnabled = True
                 Me.MnuInsertBrief.IsChecked = False
                 New_Tag_Scoring()
@@ -342,7 +342,7 @@ Exit_Sub:
             CONDENSED = ADummySource
             SHORTCONDENSED = ADummySource 'for Combos ONLY
             Label3.Content = CONDENSED
-            Call DoEvents()
+            Call RogaineID.DoEvents()
             Me.MnuInsertBrief.IsEnabled = True
             Me.MnuInsertBrief.IsChecked = False
             ' This restores the combo state captured before the other tags were scored.

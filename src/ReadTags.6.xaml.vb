@@ -38,7 +38,7 @@ Partial Public Class ReadTags
         SearchForDiscrepancies() ' fill up the Pointer array for only the teams with discrepancies.
         Label3.Content = "Error search -"
         Label3.Visibility = Visibility.Visible
-        DoEvents()
+        RogaineID.DoEvents()
         ' This is a rough time estimate. For 6 failed punches and 4 teams it is 6*4/4 = 6 seconds.
         ' Assigning to an Integer rounds the result, so 3*3/4 = 2.25 gives 2 and no prompt is
         ' shown.
@@ -302,7 +302,7 @@ Partial Public Class ReadTags
 
             MnuBackground.IsChecked = True
             Cursor = System.Windows.Input.Cursors.Wait
-            DoEvents()
+            RogaineID.DoEvents()
             LoadAllCourses()
             ' Scoring starts again from the first course in the list that was just loaded.
             CourseCounter = 0
@@ -443,7 +443,7 @@ Partial Public Class ReadTags
             Next
             Scroll_Window = New ScrollWindow
             Scroll_Window.Show()
-            DoEvents()
+            RogaineID.DoEvents()
             ScrollWindowShow()
         End If
 

@@ -85,6 +85,50 @@ Skip3:  STORERESULTS = TemporarySTORE
         If Err.Number <> 0 Then ADDtoLOG()
     End Sub
 
+    Private Sub ScanThisCourse()
+        'Sets RESCORETAGS (",tag,tag,") to the tags of course DIRNAME whose scored files are new, or changed since UpdateScoredFileDates recorded them.
+        If (ERRORTRAP = True) Then On Error Resume Next
+        RESCORETAGS = ""
+        If Not My.Computer.FileSystem.DirectoryExists(PARENTPATH & "\" & DIRNAME) Then GoTo Skip1
+        Dim ShortName As String
+        Dim TagNumber As String
+        For Each foundFile As String In System.IO.Directory.GetFiles(PARENTPATH & "\" & DIRNAME, "*.txt")
+            ShortName = System.IO.Path.GetFileName(foundFile)
+            If InStr(ShortName, "ScoreSummary", CompareMethod.Text) <> 0 Then Continue For
+            ' Same file with the same date as recorded: already scored.
+            If Array.IndexOf(ScoredFileDate, DIRNAME & "\" & ShortName & vbTab & System.IO.File.GetLastWriteTime(foundFile).ToString) > 0 Then Continue For
+            ' The tag number is the 4 characters before ".txt", as UpdateScoredFile reads it.
+            TagNumber = Microsoft.VisualBasic.Left(Right(ShortName, 8), 4)
+            If RESCORETAGS = "" Then RESCORETAGS = ","
+            If InStr(RESCORETAGS, "," & TagNumber & ",") = 0 Then RESCORETAGS = RESCORETAGS & TagNumber & ","
+        Next
+Skip1:  SUBMESSAGE = "ReadTags.ScanThisCourse"
+        If Err.Number <> 0 Then ADDtoLOG()
+    End Sub
+
+    Private Sub UpdateScoredFileDates()
+        'After background rescoring, records the new dates of the scanned course's scored files, so ScanThisCourse does not rescore them again.
+        If (ERRORTRAP = True) Then On Error Resume Next
+        ' DIRNAME may have moved on while rescoring; CourseCounter still points at the scanned course.
+        Dim CourseDir As String = CoursesToSearch(CourseCounter)
+        Dim KeptDates(0) As String
+        Dim J As Integer
+        For J = 1 To UBound(ScoredFileDate)
+            If InStr(ScoredFileDate(J), CourseDir & "\", CompareMethod.Text) <> 1 Then
+                ReDim Preserve KeptDates(UBound(KeptDates) + 1)
+                KeptDates(UBound(KeptDates)) = ScoredFileDate(J)
+            End If
+        Next
+        ScoredFileDate = KeptDates
+        For Each foundFile As String In System.IO.Directory.GetFiles(PARENTPATH & "\" & CourseDir, "*.txt")
+            If InStr(System.IO.Path.GetFileName(foundFile), "ScoreSummary", CompareMethod.Text) <> 0 Then Continue For
+            ReDim Preserve ScoredFileDate(UBound(ScoredFileDate) + 1)
+            ScoredFileDate(UBound(ScoredFileDate)) = CourseDir & "\" & System.IO.Path.GetFileName(foundFile) & vbTab & System.IO.File.GetLastWriteTime(foundFile).ToString
+        Next
+        SUBMESSAGE = "ReadTags.UpdateScoredFileDates"
+        If Err.Number <> 0 Then ADDtoLOG()
+    End Sub
+
     Private Sub ScrollWindowShow()
         If (ERRORTRAP = True) Then On Error Resume Next
         Dim I As Integer
@@ -460,6 +504,7 @@ Skip3:  SUBMESSAGE = "ReadTags.Label8_Click"
 #End Region
 
     Private Sub MnuAllBrief_ClickHandler() Handles MnuAllBrief.Click
+        MnuAllBrief_Click()
     End Sub
 
     Private Sub MnuAllBrief_Click() 'whether or not all tags scored have a brief punch for this course.

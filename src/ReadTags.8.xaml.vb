@@ -89,6 +89,7 @@ Partial Public Class ReadTags
     End Sub
 
     Private Sub MnuTeamPrintout_ClickHandler() Handles MnuTeamPrintout.Click
+        MnuTeamPrintout_Click()
     End Sub
 
     Private Sub MnuTeamPrintout_Click()

@@ -406,4 +406,11 @@ Partial Public Class ReadTags
     ''' </summary>
     Public DateShown As Boolean
     Private FormJustLoaded As Boolean
+    Private RESCORETAGS As String
+    Private ScoredFileDate() As String
+    Private PrintCourseTitle As String
+    Private StartTimeOfDirname As String
+    Private TagSectorLineCount As Integer
+    Public Shared ShowPrintSpeed As Boolean
+    Public Shared ThreadWarningKilled As Boolean
 End Class

@@ -155,7 +155,7 @@ Partial Public Class ReadTags
         Label7.ToolTip = "Opens the RESULTS printing window." & vbCrLf & _
         "Use this after all TAGS have been scored."
         MESSAGEACTIVE = False
-        OpenForm = Me.Name
+        RogaineID.OpenForm = Me.Name
         CALLINGFORM = Me
         CALLINGWINDOW = Me
         READ_TAGS = Me

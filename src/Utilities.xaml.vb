@@ -322,6 +322,7 @@ errorexit:
         Dim BYTE31 As String
         Dim BYTE32 As String
         Dim TEAMNAME As String
+        Dim TeamNum As String
         teamnotscoredline = CURRENT_LINE
         ' Only PartScored rows carry "unscored from"; NotScored rows end in "not scored.", so this
         ' check tells the two apart.
