@@ -3,7 +3,6 @@ Imports System.Windows.Threading
 Imports System.Windows.Media
 Imports System.Windows.Xps.Packaging
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class ReadTags
     Inherits System.Windows.Window
 
@@ -407,149 +406,11 @@ Partial Public Class ReadTags
     ''' </summary>
     Public DateShown As Boolean
     Private FormJustLoaded As Boolean
-
-    ''' <summary>
-    ''' For WithEvents fields, assigning a different object moves any Handles handlers from the old
-    ''' object to the new one. Setting the field to Nothing detaches them.
-    ''' </summary>
-    Friend WithEvents WPFReadTags As ReadTags
-    Friend WithEvents MainGrid As System.Windows.Controls.Grid
-    Friend WithEvents BackCanvas As System.Windows.Controls.Canvas
-    Friend WithEvents menu As System.Windows.Controls.Menu
-    Friend WithEvents MnuTOOLSmain As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDeleteLevel0 As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDeleteSummaries As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDeleteAllScores As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuScoredHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuFindTeams As System.Windows.Controls.MenuItem
-    Friend WithEvents ShowFailedPunchList As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDaylight As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuBackground As System.Windows.Controls.MenuItem
-    Friend WithEvents PrintOptions As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuRestoreDefaults As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuErase As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuPortUnstick As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDebug As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDummyPrint As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuTagReader As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDump As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuHandshake As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSlowHandshake As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDEBUGraw As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDEBUGhelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDEBUGrawstart As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDEBUGrawstop As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuRedateRawTags As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuPrintSpeed As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuTeamOptions As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuTeamPrintout As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuExclude As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuMaxScore As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuLostTag As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuView As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuLastSplash As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuLastMessage As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuRollingResults As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuScrollSettings As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuBrief As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSuppress As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuAllBrief As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuInsertBrief As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuNetwork As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuNetworkHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuGeneralHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSpecificHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuNetworkFolders As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuNetworkUpdate As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuNetworkEnable As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSEARCH As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuHelpMaster As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuExpandedHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuRescoring As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuWhatToChange As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuBriefHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuFinishHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuPunchHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuTagsHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuManualHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuBoundaryHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents Frame11 As System.Windows.Controls.Frame
-    Friend WithEvents Text8 As System.Windows.Controls.TextBox
-    Friend WithEvents Frame1 As System.Windows.Controls.Frame
-    Friend WithEvents Label2 As System.Windows.Controls.Label
-    Friend WithEvents Label6 As System.Windows.Controls.Label
-    Friend WithEvents Label9 As System.Windows.Controls.Label
-    ''' <summary>
-    ''' Declared as a TextBox despite its name, so its content is in Text, not Content.
-    ''' </summary>
-    Friend WithEvents Label5 As System.Windows.Controls.TextBox
-    Friend WithEvents Text1 As System.Windows.Controls.TextBox
-    Friend WithEvents Label10 As System.Windows.Controls.Label
-    Friend WithEvents Label11 As System.Windows.Controls.Label
-    Friend WithEvents Label12 As System.Windows.Controls.Label
-    Friend WithEvents Label3 As System.Windows.Controls.Label
-    ''' <summary>
-    ''' Also a TextBox, read and written through Text.
-    ''' </summary>
-    Friend WithEvents Label1 As System.Windows.Controls.TextBox
-    ''' <summary>
-    ''' A Canvas despite its name. Children are placed by Canvas.Left and Canvas.Top, and it has no
-    ''' navigation.
-    ''' </summary>
-    Friend WithEvents Frame3 As System.Windows.Controls.Canvas
-    Friend WithEvents DTPicker2text As System.Windows.Controls.TextBox
-    Friend WithEvents Command2 As System.Windows.Controls.Button
-    Friend WithEvents Command3 As System.Windows.Controls.Button
-    Friend WithEvents Command4 As System.Windows.Controls.Button
-    Friend WithEvents Command5 As System.Windows.Controls.Button
-    Friend WithEvents Frame5 As System.Windows.Controls.Frame
-    Friend WithEvents Text3 As System.Windows.Controls.TextBox
-    Friend WithEvents Text4 As System.Windows.Controls.TextBox
-    Friend WithEvents Command1 As System.Windows.Controls.Button
-    Friend WithEvents Command6 As System.Windows.Controls.Button
-    Friend WithEvents Command9 As System.Windows.Controls.Button
-    ''' <summary>
-    ''' A Button despite its name. Its caption is Content, and clicks arrive through Click.
-    ''' </summary>
-    Friend WithEvents Label8 As System.Windows.Controls.Button
-    ''' <summary>
-    ''' A TextBlock, so its content is Text and it takes no input.
-    ''' </summary>
-    Friend WithEvents Label13 As System.Windows.Controls.TextBlock
-    ''' <summary>
-    ''' The Value of a primitive ScrollBar is a Double between Minimum and Maximum. Round it before
-    ''' using it as a line or array index.
-    ''' </summary>
-    Friend WithEvents Vscroll1 As System.Windows.Controls.Primitives.ScrollBar
-    Friend WithEvents Command8 As System.Windows.Controls.Button
-    Friend WithEvents Command18 As System.Windows.Controls.Button
-    Friend WithEvents Command16 As System.Windows.Controls.Button
-    Friend WithEvents Text6 As System.Windows.Controls.TextBox
-    Friend WithEvents Frame6 As System.Windows.Controls.Frame
-    Friend WithEvents Text5 As System.Windows.Controls.TextBox
-    Friend WithEvents Command10 As System.Windows.Controls.Button
-    ''' <summary>
-    ''' IsChecked is Nullable(Of Boolean). Test it with = True or GetValueOrDefault, since Nothing
-    ''' is possible in the three-state mode.
-    ''' </summary>
-    Friend WithEvents Check1 As System.Windows.Controls.CheckBox
-    Friend WithEvents Label7 As System.Windows.Controls.Label
-    Friend WithEvents KillPrint As System.Windows.Controls.Label
-    Friend WithEvents Lost_Tag As System.Windows.Controls.Button
-    Friend WithEvents ProgressBar1 As System.Windows.Controls.ProgressBar
-    Friend WithEvents Label4 As System.Windows.Controls.Label
-    Friend WithEvents Command7 As System.Windows.Controls.Button
-    ''' <summary>
-    ''' SelectedIndex is -1 when nothing is selected, so check it before using it as an array index.
-    ''' </summary>
-    Friend WithEvents List1 As System.Windows.Controls.ListBox
-    Friend WithEvents Check2 As System.Windows.Controls.CheckBox
-    Friend WithEvents Frame2 As System.Windows.Controls.Frame
-    Friend WithEvents Text9 As System.Windows.Controls.TextBox
-    Friend WithEvents Command12 As System.Windows.Controls.Button
-    Friend WithEvents List2 As System.Windows.Controls.ListBox
-    Friend WithEvents Frame4 As System.Windows.Controls.Frame
-    Friend WithEvents Text2 As System.Windows.Controls.TextBox
-    Friend WithEvents Command11 As System.Windows.Controls.Button
+    Private RESCORETAGS As String
+    Private ScoredFileDate() As String
+    Private PrintCourseTitle As String
+    Private StartTimeOfDirname As String
+    Private TagSectorLineCount As Integer
+    Public Shared ShowPrintSpeed As Boolean
+    Public Shared ThreadWarningKilled As Boolean
 End Class
