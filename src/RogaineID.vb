@@ -35,14 +35,6 @@ Partial Public Class RogaineID
     Private RootEventPath As String
     Private Shared OrigPath As String
 
-    Friend WithEvents MnuThreadEnabled As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuZOOMnormal As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSoundOn As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSoundBeep As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSoundOff As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuWorkspacePoint As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuWorkspaceOld As System.Windows.Controls.MenuItem
-
     Private Sub PrinterDefaults() Handles MnuPrintRestore.Click
         Dim PRINTFILE As String = PARENTPATH & "\TagReader_Options.txt"
         Dim HolderString As String

@@ -2,7 +2,6 @@ Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Threading
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class RogaineID
     Inherits System.Windows.Window
 
@@ -52,66 +51,6 @@ Partial Public Class RogaineID
     Private Timer1 As System.Windows.Threading.DispatcherTimer
     Public Shared UIIndex As Integer
     Private MyRatio As Double
-
-    Friend WithEvents WPFRogaineID As RogaineID
-    Friend WithEvents MainGrid As System.Windows.Controls.Grid
-    Friend WithEvents menu As System.Windows.Controls.Menu
-    Friend WithEvents MnuEvent As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuNew As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuLOAD As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSAVE As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSAVE_AS As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuBasic As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuOptions As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuComport As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuPrintThread As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDefaults As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuPrintRestore As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuScoreRestore As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuALLDEFAULTS As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuAuto As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuEraseOn As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuEraseHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuZOOM As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuZOOMchoose As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuZOOMhelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSound As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuTools As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuEventPath As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuWorkDummy As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuWorkSpace As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuErrorMain As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuErrorHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuErrors As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuOpenHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuAbout As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuRevisionHistory As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDevNotes As System.Windows.Controls.MenuItem
-    Friend WithEvents BackCanvas As System.Windows.Controls.Canvas
-    Friend WithEvents Label2 As System.Windows.Shapes.Rectangle
-    Friend WithEvents Command10 As System.Windows.Controls.Button
-    Friend WithEvents Command4 As System.Windows.Controls.Button
-    Friend WithEvents Command2 As System.Windows.Controls.Button
-    Friend WithEvents Label3 As System.Windows.Shapes.Rectangle
-    Friend WithEvents Command8 As System.Windows.Controls.Button
-    Friend WithEvents Command1 As System.Windows.Controls.Button
-    Friend WithEvents Command3 As System.Windows.Controls.Button
-    Friend WithEvents Label1 As System.Windows.Controls.TextBlock
-    Friend WithEvents Command7 As System.Windows.Controls.Button
-    Friend WithEvents Command5 As System.Windows.Controls.Button
-    Friend WithEvents Command9 As System.Windows.Controls.Button
-    Friend WithEvents GroupBox1 As System.Windows.Controls.GroupBox
-    Friend WithEvents Label6 As System.Windows.Controls.Label
-    Friend WithEvents TextBox1 As System.Windows.Controls.TextBox
-    Friend WithEvents Frame4 As System.Windows.Controls.Frame
-    Friend WithEvents Label4a As System.Windows.Controls.Label
-    Friend WithEvents Label4 As System.Windows.Controls.Label
-    Friend WithEvents Label5 As System.Windows.Controls.Label
-    Friend WithEvents Command11 As System.Windows.Controls.Button
-    Friend WithEvents Button1 As System.Windows.Controls.Button
-    Friend WithEvents Text4 As System.Windows.Controls.TextBox
-    Friend WithEvents Text3 As System.Windows.Controls.TextBox
 
     Public Sub New()
         InitializeComponent()
