@@ -468,4 +468,38 @@ Partial Public Class RogaineID
         End If
     End Sub
 
+    ''' <summary>
+    ''' The serial ports on this computer, which Timer1_Tick tries in turn from AvailablePorts(0).
+    ''' </summary>
+    Private Sub LoadPortsList()
+        AvailablePorts = SerialPort.GetPortNames()
+        AvailablePortCount = 0
+    End Sub
+
+    ''' <summary>
+    ''' Opens the event-day BASIC reader window, or keeps the one already open. Callers focus
+    ''' BASIC_READER next.
+    ''' </summary>
+    Private Sub OpenBasicWindow()
+        For Each W As Window In Application.Current.Windows
+            If W.Name = "WPFBasicReader" Then Exit Sub
+        Next
+        BASIC_READER = New BasicReader
+        BASIC_READER.Show()
+    End Sub
+
+    ''' <summary>
+    ''' Sets ENGLISH from the Windows region, for the daylight saving rules. Other regions leave it
+    ''' unset.
+    ''' </summary>
+    Private Sub FindLanguage()
+        Select Case Globalization.CultureInfo.CurrentCulture.Name
+            Case "en-NZ" : ENGLISH = "NZ"
+            Case "en-AU" : ENGLISH = "AUS"
+            Case "en-US" : ENGLISH = "USA"
+            Case "en-CA" : ENGLISH = "Canada"
+            Case "en-GB" : ENGLISH = "UK"
+        End Select
+    End Sub
+
 End Class

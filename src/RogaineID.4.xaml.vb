@@ -12,7 +12,7 @@ Imports System.Windows.Threading
 Partial Public Class RogaineID
     Inherits Window
 
-    Private Sub Timer1_Tick()
+    Private Sub Timer1_Tick() Handles Timer1.Tick
         SUBMESSAGE = ""                                          'initialize the error system
         MAINMESSAGE = "Timer1_Tick"
         If ERRORTRAP Then On Error Resume Next

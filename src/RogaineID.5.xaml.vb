@@ -322,7 +322,7 @@ Partial Public Class RogaineID
     End Sub
     Private Sub MnuAbout_Click(sender As Object, e As EventArgs) Handles MnuAbout.Click
         ' Style 64 is the information icon with an OK button only.
-        reply = MsgBox(VersionName, 64, "This WPF release of RogaineSCORE")
+        reply = MsgBox(THISVERSION, 64, "This WPF release of RogaineSCORE")
     End Sub
 
 

@@ -147,7 +147,7 @@ Partial Public Class RogaineID
         SPEAK("DING")
     End Sub
 
-    Private Sub ScoreWindowSize() Handles MnuScoreRestore.Click
+    Private Sub ScoreWindowSize()
         Dim ChosenFolder As String
         ChosenFolder = PARENTPATH & "\DisplayOptions.txt"
         Dim BOGUS As Integer

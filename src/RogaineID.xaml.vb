@@ -45,15 +45,74 @@ Partial Public Class RogaineID
     Private StartupPort As String
     Private Courses() As String
     Private RogaineDocsPath As String
-    Private VersionName As String
     Private Shared filePath As String
     Private Shared ErrorLogFile() As String
-    Private Timer1 As System.Windows.Threading.DispatcherTimer
+    Private WithEvents Timer1 As System.Windows.Threading.DispatcherTimer
     Public Shared UIIndex As Integer
     Private MyRatio As Double
 
     Public Sub New()
         InitializeComponent()
+    End Sub
+
+    ''' <summary>
+    ''' Start-up. Sets the globals the other windows expect from the main window, finds the event
+    ''' folder (the last one used, or the first-run Sample Event), loads its workspace and screen
+    ''' size, opens the serial port with the saved COM options and starts the reader search when
+    ''' the computer has ports.
+    ''' </summary>
+    Private Sub Form_Load() Handles Me.Loaded
+        ROGAINE_ID = Me
+        ROGAINEIDOBJECT = Me
+        OpenForm = Me.Name
+        CALLINGFORMCLEAR()
+        ' ERRLOG entries start at 1, so an upper bound of 0 means nothing was logged.
+        ReDim ERRLOG(0)
+        LoadVersion()
+        EXECURDIR = My.Application.Info.DirectoryPath
+        MYDOCSPATH = Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)
+        ' The last event folder is kept in WorkEnvironment.txt by the FOLDER... Workspace menus: in
+        ' the program folder, or in C:\ProgramData\DradeRelData for a Program Files install.
+        Dim EnvFile As String = EXECURDIR & "\WorkEnvironment.txt"
+        If InStr(1, EXECURDIR, "C:\Program Files", vbTextCompare) Then EnvFile = "C:\ProgramData\DradeRelData\WorkEnvironment.txt"
+        If My.Computer.FileSystem.FileExists(EnvFile) Then
+            For Each EnvLine As String In IO.File.ReadAllLines(EnvFile)
+                If Strings.Left(EnvLine, 13) = "PARENTPATH = " Then PARENTPATH = Mid(EnvLine, 14)
+            Next
+        End If
+        EnvironmentSetup()
+        If QuitNow Then
+            Close()
+            Exit Sub
+        End If
+        LoadWorkspace()
+
+        ' Screen_Options.txt holds "ScreenMag=<factor>". Without it the factor is 1.
+        SCREENMAG = 1
+        If My.Computer.FileSystem.FileExists(PARENTPATH & "\Screen_Options.txt") Then SCREENMAG = Val(Mid(IO.File.ReadAllLines(PARENTPATH & "\Screen_Options.txt")(0), 11))
+        LastScreenMag = SCREENMAG
+        If SCREENMAG <> 1 Then MnuZOOMnormal.IsEnabled = True
+        ' The recommended factor fits the largest window, 1000 wide, to the screen.
+        DefaultScreenMag = Math.Round(My.Computer.Screen.WorkingArea.Width / 1000, 1)
+        TitleHeight = 30
+        MyRatio = (Height - TitleHeight) / Width
+        FormJustLoaded = True
+        Width *= SCREENMAG
+
+        MyPort = New IO.Ports.SerialPort
+        AddHandler MyPort.DataReceived, AddressOf DataReceivedHandler
+        MaxPortNumber = 12
+        ComportOptionLoad()
+        Text4.Text = PORT
+        Text3.Text = MaxPortNumber
+        Timer1 = New DispatcherTimer
+        ' Timer1_Tick tries the saved port first, then counts down 4 seconds and tries each port
+        ' in the list. With no ports, Label1 waits for a click.
+        LoadPortsList()
+        PortIndex = 1
+        Timer1.Interval = TimeSpan.FromMilliseconds(2000)
+        If UBound(AvailablePorts) >= 0 Then Timer1.Start()
+        ReportErors()
     End Sub
 
     Public Sub UIChange(ByVal inDex As Integer)
@@ -119,7 +178,7 @@ Partial Public Class RogaineID
         Label1.Visibility = Visibility.Visible
         DoEvents()
     End Sub
-    Private Sub RogaineID_Closing()
+    Private Sub RogaineID_Closing() Handles Me.Closing
         'Me=RogaineID
         Dim FormToClose As String
         FormToClose = CALLINGFORM.Name.ToString
@@ -141,10 +200,11 @@ Partial Public Class RogaineID
             End If
         End If
         Dim AllForms(0) As Object
-        ' The test on FormToClose is the same for every window. Either every window with a
-        ' non-empty Name closes, or none do.
+        ' The test on FormToClose is the same for every window. Either every other window with a
+        ' non-empty Name closes, or none do. This window is closing already and cannot be closed
+        ' again from its Closing event.
         For Each Form As Window In Application.Current.Windows
-            If Len(Form.Name.ToString) <> 0 And Strings.Left(FormToClose, 3) = "WPF" Then Form.Close()
+            If Len(Form.Name.ToString) <> 0 And Strings.Left(FormToClose, 3) = "WPF" And Form IsNot Me Then Form.Close()
         Next
     End Sub
     Private Sub ReportErors()
