@@ -68,6 +68,8 @@ Partial Public Class RogaineID
         CALLINGFORMCLEAR()
         ' ERRLOG entries start at 1, so an upper bound of 0 means nothing was logged.
         ReDim ERRLOG(0)
+        ' Error trapping is assumed, as LoadWorkspace does, so the Err checks in EnvironmentSetup work.
+        ERRORTRAP = True
         LoadVersion()
         EXECURDIR = My.Application.Info.DirectoryPath
         MYDOCSPATH = Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)
