@@ -2,7 +2,6 @@ Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Threading
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class RogaineID
     Inherits System.Windows.Window
 
@@ -46,75 +45,76 @@ Partial Public Class RogaineID
     Private StartupPort As String
     Private Courses() As String
     Private RogaineDocsPath As String
-    Private VersionName As String
     Private Shared filePath As String
     Private Shared ErrorLogFile() As String
-    Private Timer1 As System.Windows.Threading.DispatcherTimer
+    Private WithEvents Timer1 As System.Windows.Threading.DispatcherTimer
     Public Shared UIIndex As Integer
     Private MyRatio As Double
 
-    Friend WithEvents WPFRogaineID As RogaineID
-    Friend WithEvents MainGrid As System.Windows.Controls.Grid
-    Friend WithEvents menu As System.Windows.Controls.Menu
-    Friend WithEvents MnuEvent As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuNew As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuLOAD As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSAVE As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSAVE_AS As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuBasic As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuOptions As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuComport As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuPrintThread As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDefaults As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuPrintRestore As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuScoreRestore As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuALLDEFAULTS As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuAuto As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuEraseOn As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuEraseHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuZOOM As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuZOOMchoose As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuZOOMhelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuSound As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuTools As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuEventPath As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuWorkDummy As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuWorkSpace As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuErrorMain As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuErrorHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuErrors As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuOpenHelp As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuAbout As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuRevisionHistory As System.Windows.Controls.MenuItem
-    Friend WithEvents MnuDevNotes As System.Windows.Controls.MenuItem
-    Friend WithEvents BackCanvas As System.Windows.Controls.Canvas
-    Friend WithEvents Label2 As System.Windows.Shapes.Rectangle
-    Friend WithEvents Command10 As System.Windows.Controls.Button
-    Friend WithEvents Command4 As System.Windows.Controls.Button
-    Friend WithEvents Command2 As System.Windows.Controls.Button
-    Friend WithEvents Label3 As System.Windows.Shapes.Rectangle
-    Friend WithEvents Command8 As System.Windows.Controls.Button
-    Friend WithEvents Command1 As System.Windows.Controls.Button
-    Friend WithEvents Command3 As System.Windows.Controls.Button
-    Friend WithEvents Label1 As System.Windows.Controls.TextBlock
-    Friend WithEvents Command7 As System.Windows.Controls.Button
-    Friend WithEvents Command5 As System.Windows.Controls.Button
-    Friend WithEvents Command9 As System.Windows.Controls.Button
-    Friend WithEvents GroupBox1 As System.Windows.Controls.GroupBox
-    Friend WithEvents Label6 As System.Windows.Controls.Label
-    Friend WithEvents TextBox1 As System.Windows.Controls.TextBox
-    Friend WithEvents Frame4 As System.Windows.Controls.Frame
-    Friend WithEvents Label4a As System.Windows.Controls.Label
-    Friend WithEvents Label4 As System.Windows.Controls.Label
-    Friend WithEvents Label5 As System.Windows.Controls.Label
-    Friend WithEvents Command11 As System.Windows.Controls.Button
-    Friend WithEvents Button1 As System.Windows.Controls.Button
-    Friend WithEvents Text4 As System.Windows.Controls.TextBox
-    Friend WithEvents Text3 As System.Windows.Controls.TextBox
-
     Public Sub New()
         InitializeComponent()
+    End Sub
+
+    ''' <summary>
+    ''' Start-up. Sets the globals the other windows expect from the main window, finds the event
+    ''' folder (the last one used, or the first-run Sample Event), loads its workspace and screen
+    ''' size, opens the serial port with the saved COM options and starts the reader search when
+    ''' the computer has ports.
+    ''' </summary>
+    Private Sub Form_Load() Handles Me.Loaded
+        ROGAINE_ID = Me
+        ROGAINEIDOBJECT = Me
+        OpenForm = Me.Name
+        CALLINGFORMCLEAR()
+        ' ERRLOG entries start at 1, so an upper bound of 0 means nothing was logged.
+        ReDim ERRLOG(0)
+        ' Error trapping is assumed, as LoadWorkspace does, so the Err checks in EnvironmentSetup work.
+        ERRORTRAP = True
+        LoadVersion()
+        EXECURDIR = My.Application.Info.DirectoryPath
+        MYDOCSPATH = Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)
+        ' The last event folder is kept in WorkEnvironment.txt by the FOLDER... Workspace menus: in
+        ' the program folder, or in C:\ProgramData\DradeRelData for a Program Files install.
+        Dim EnvFile As String = EXECURDIR & "\WorkEnvironment.txt"
+        If InStr(1, EXECURDIR, "C:\Program Files", vbTextCompare) Then EnvFile = "C:\ProgramData\DradeRelData\WorkEnvironment.txt"
+        If My.Computer.FileSystem.FileExists(EnvFile) Then
+            For Each EnvLine As String In IO.File.ReadAllLines(EnvFile)
+                If Strings.Left(EnvLine, 13) = "PARENTPATH = " Then PARENTPATH = Mid(EnvLine, 14)
+            Next
+        End If
+        EnvironmentSetup()
+        If QuitNow Then
+            Close()
+            Exit Sub
+        End If
+        LoadWorkspace()
+
+        ' Screen_Options.txt holds "ScreenMag=<factor>". Without it the factor is 1.
+        SCREENMAG = 1
+        If My.Computer.FileSystem.FileExists(PARENTPATH & "\Screen_Options.txt") Then SCREENMAG = Val(Mid(IO.File.ReadAllLines(PARENTPATH & "\Screen_Options.txt")(0), 11))
+        LastScreenMag = SCREENMAG
+        If SCREENMAG <> 1 Then MnuZOOMnormal.IsEnabled = True
+        ' The recommended factor fits the largest window, 1000 wide, to the screen.
+        DefaultScreenMag = Math.Round(My.Computer.Screen.WorkingArea.Width / 1000, 1)
+        TitleHeight = 30
+        MyRatio = (Height - TitleHeight) / Width
+        FormJustLoaded = True
+        Width *= SCREENMAG
+
+        MyPort = New IO.Ports.SerialPort
+        AddHandler MyPort.DataReceived, AddressOf DataReceivedHandler
+        MaxPortNumber = 12
+        ComportOptionLoad()
+        Text4.Text = PORT
+        Text3.Text = MaxPortNumber
+        Timer1 = New DispatcherTimer
+        ' Timer1_Tick tries the saved port first, then counts down 4 seconds and tries each port
+        ' in the list. With no ports, Label1 waits for a click.
+        LoadPortsList()
+        PortIndex = 1
+        Timer1.Interval = TimeSpan.FromMilliseconds(2000)
+        If UBound(AvailablePorts) >= 0 Then Timer1.Start()
+        ReportErors()
     End Sub
 
     Public Sub UIChange(ByVal inDex As Integer)
@@ -180,7 +180,7 @@ Partial Public Class RogaineID
         Label1.Visibility = Visibility.Visible
         DoEvents()
     End Sub
-    Private Sub RogaineID_Closing()
+    Private Sub RogaineID_Closing() Handles Me.Closing
         'Me=RogaineID
         Dim FormToClose As String
         FormToClose = CALLINGFORM.Name.ToString
@@ -202,10 +202,11 @@ Partial Public Class RogaineID
             End If
         End If
         Dim AllForms(0) As Object
-        ' The test on FormToClose is the same for every window. Either every window with a
-        ' non-empty Name closes, or none do.
+        ' The test on FormToClose is the same for every window. Either every other window with a
+        ' non-empty Name closes, or none do. This window is closing already and cannot be closed
+        ' again from its Closing event.
         For Each Form As Window In Application.Current.Windows
-            If Len(Form.Name.ToString) <> 0 And Strings.Left(FormToClose, 3) = "WPF" Then Form.Close()
+            If Len(Form.Name.ToString) <> 0 And Strings.Left(FormToClose, 3) = "WPF" And Form IsNot Me Then Form.Close()
         Next
     End Sub
     Private Sub ReportErors()
