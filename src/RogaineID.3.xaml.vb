@@ -284,11 +284,11 @@ Partial Public Class RogaineID
             If MyPort.IsOpen Then
                 ' The line sent before closing depends on which form was open. Any other OpenForm
                 ' value closes the port without sending anything.
-                If OpenForm = "SetupPunches" Or OpenForm = "ReadPunches" Or OpenForm = "EventSetup" Then
+                If OpenForm = "WPFSetupPunches" Or OpenForm = "WPFReadPunches" Or OpenForm = "WPFEventSetup" Then
                     OUTPUT_LINE = "B100"
                     SendLineLF()
                 End If
-                If OpenForm = "InitialiseTags" Or OpenForm = "TeamTagNumbers" Or OpenForm = "ReadTags" Then
+                If OpenForm = "WPFInitialiseTags" Or OpenForm = "WPFTeamTagNumbers" Or OpenForm = "WPFReadTags" Then
                     OUTPUT_LINE = "T100"
                     SendLineLF()
                 End If

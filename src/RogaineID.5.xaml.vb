@@ -292,11 +292,11 @@ Partial Public Class RogaineID
                 ' The command sent depends on the window named in OpenForm. Punch and event
                 ' windows get "B100" and tag windows get "T100". Any other value of OpenForm sends
                 ' nothing.
-                If OpenForm = "SetupPunches" Or OpenForm = "ReadPunches" Or OpenForm = "EventSetup" Then
+                If OpenForm = "WPFSetupPunches" Or OpenForm = "WPFReadPunches" Or OpenForm = "WPFEventSetup" Then
                     OUTPUT_LINE = "B100"
                     SendLineLF()
                 End If
-                If OpenForm = "InitialiseTags" Or OpenForm = "TeamTagNumbers" Or OpenForm = "ReadTags" Then
+                If OpenForm = "WPFInitialiseTags" Or OpenForm = "WPFTeamTagNumbers" Or OpenForm = "WPFReadTags" Then
                     OUTPUT_LINE = "T100"
                     SendLineLF()
                 End If

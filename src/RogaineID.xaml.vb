@@ -190,11 +190,11 @@ Partial Public Class RogaineID
         ' call.
         If MyPort IsNot Nothing Then
             If MyPort.IsOpen Then
-                If OpenForm.ToString = "SetupPunches" Or OpenForm.ToString = "ReadPunches" Or OpenForm.ToString = "EventSetup" Then
+                If OpenForm.ToString = "WPFSetupPunches" Or OpenForm.ToString = "WPFReadPunches" Or OpenForm.ToString = "WPFEventSetup" Then
                     OUTPUT_LINE = "B100"
                     Call SendLineLF()
                 End If
-                If OpenForm.ToString = "InitialiseTags" Or OpenForm.ToString = "TeamTagNumbers" Or OpenForm.ToString = "ReadTags" Then
+                If OpenForm.ToString = "WPFInitialiseTags" Or OpenForm.ToString = "WPFTeamTagNumbers" Or OpenForm.ToString = "WPFReadTags" Then
                     OUTPUT_LINE = "T100"
                     Call SendLineLF()
                 End If
