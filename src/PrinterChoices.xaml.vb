@@ -126,7 +126,7 @@ Public Class PrinterChoices
         ' assignments below then overwrite BYTE8 to BYTED.
         PrepareSamplePrint()
         BYTE8 = MyDefaultPrinter
-        BYTE9 = MyPrinter
+        BYTE9 = RogaineID.MyPrinter
         BYTEA = Combo1.Text
         BYTEB = Combo2.Text
         BYTEC = PPaperSize
@@ -166,7 +166,7 @@ Public Class PrinterChoices
             MyDefaultFont = BYTE9
             LocalFontSize = BYTEA
             MyMargin = MarginText.Text
-            MyPrinter = Combo2.Text
+            RogaineID.MyPrinter = Combo2.Text
             ' READTAGS sample unless the job name equals one of the results jobs. These strings
             ' must match the Combo3 items exactly.
             BYTEE = My.Resources.PrintSampleREADTAGS
@@ -718,7 +718,7 @@ Public Class PrinterChoices
         MAINMESSAGE = "Form_Load"
         SUBMESSAGE = ""
 
-        OpenForm = Me.Name
+        RogaineID.OpenForm = Me.Name
 
         CallingFormBlank = False
 
@@ -1281,7 +1281,7 @@ Public Class PrinterChoices
                             ' SelectedPrinter.
                             If CURRENT_LINE <> "" Then SelectedPrinter = BYTE0
                             ' MyPrinter is set only when nothing has set it before.
-                            If MyPrinter Is Nothing Then MyPrinter = SelectedPrinter
+                            If RogaineID.MyPrinter Is Nothing Then RogaineID.MyPrinter = SelectedPrinter
                         End If
                     End If
                 Loop
@@ -1445,7 +1445,7 @@ Public Class PrinterChoices
         ' SelectedPrinter's position, then the default printer's.
         DefaultValue = MyDefaultPrinter
         RealPrinter = MyDefaultPrinter
-        If MyPrinter <> "" Then DefaultValue = MyPrinter
+        If RogaineID.MyPrinter <> "" Then DefaultValue = RogaineID.MyPrinter
 
         For Each DisplayPrinter In System.Drawing.Printing.PrinterSettings.InstalledPrinters
             RealPrinter = DisplayPrinter
@@ -1592,7 +1592,7 @@ Public Class PrinterChoices
         End Try
         Try
 
-            If SelectedPrinter <> "" Then MyPrinter = SelectedPrinter
+            If SelectedPrinter <> "" Then RogaineID.MyPrinter = SelectedPrinter
 
             HoldPPaperSize = PPaperSize
             SUBMESSAGE = SUBMESSAGE & "SaveSourceFiles2"
@@ -1776,8 +1776,8 @@ Public Class PrinterChoices
         Next
         SUBMESSAGE += "1 "
         ' While MyPrinter is Nothing, no printer change is reported.
-        If Not MyPrinter Is Nothing Then
-            If MyPrinter <> SelectedPrinter Then ShowChanges = True : Differences = Differences & "Selected Printer changed from " & MyPrinter & " to " & SelectedPrinter & vbCrLf
+        If Not RogaineID.MyPrinter Is Nothing Then
+            If RogaineID.MyPrinter <> SelectedPrinter Then ShowChanges = True : Differences = Differences & "Selected Printer changed from " & RogaineID.MyPrinter & " to " & SelectedPrinter & vbCrLf
         End If
         If (PPaperSize <> HoldPPaperSize) Then
             ShowChanges = True : Differences = Differences & "Printer paper size changed from " & HoldPPaperSize & " to " & PPaperSize & vbCrLf

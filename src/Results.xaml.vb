@@ -36,6 +36,48 @@ Public Class Results
 	Private TitleHeight As Double
 	Private FormJustLoaded As Boolean
 	Private CallFromReadTags As Boolean
+	''' <summary>The kind of results printed: "Results" (all), "Winners" or "Categories".</summary>
+	Private ResultsType As String
+	Private ResultsDebug As Boolean
+	Private DoingFormLoad As Boolean
+	Private PrinterMessage As String
+	Private DesiredOrientation As String
+	''' <summary>The course folder printed, such as "Course 3".</summary>
+	Public SelectedCourse As String
+	''' <summary>Course lines of TagReader_Options.txt from index 1: name, start time, finish, ...</summary>
+	Private CourseData() As String
+	Private TagAndNames() As String
+	Private TagNamesFile() As String
+	Private TagnumFile() As String
+	Private CategoryNames() As String
+	Private CatString As String
+	Private CriterionFile As String
+	Private CriterionResults() As String
+	Private PunchAverage() As Double
+	Private AverageTime As Date
+	Private tagList() As String
+	Private UnitedCourseName As String
+	Private UnitedCourseNames() As String
+	Private UnitedSummary() As String
+	Private TotalNames() As String
+	Private CombineNames As Boolean
+	Private NamesFound As Boolean
+	Private NamesFillerLine As String
+	Private LowResultIndex As Integer
+	Private LastLowResultIndex As Integer
+	Private lowER As Boolean
+	Private highER As Boolean
+	Private tempLine As String
+	Private TempWrite() As String
+	Private HeaderLine1 As String
+	Private HeaderLine2 As String
+	Private ExtraLines As Integer
+	Private LineCount As Long
+	Private PageCount As Long
+	Private TotalPages As Integer
+	Private LineMaxLength As Integer
+	Private SaveFileName As String
+	Private LocalPath As String
 	Private Sub Me_Sizechanged() Handles Me.SizeChanged
 		If FormJustLoaded Then
 			Me.Height = MyRatio * Me.Width + TitleHeight
@@ -295,7 +337,7 @@ Public Class Results
 				Label1.Foreground = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 255))
 				Label1.Content = "WAIT -"
 				Label1.Visibility = Windows.Visibility.Visible
-				DoEvents()
+				RogaineID.DoEvents()
 			End If
 			SetUpPrintOptions()
 			SelectedCourse = List1.SelectedItems(N).ToString()
@@ -395,7 +437,7 @@ Public Class Results
 		Label1.Foreground = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 255))
 		Label1.Content = "WAIT -"
 		Label1.Visibility = Windows.Visibility.Visible
-		DoEvents()
+		RogaineID.DoEvents()
 		SetUpPrintOptions()
 		SelectedCourse = List1.Items(N).ToString()
 		PrintThisCourse()
@@ -429,6 +471,329 @@ Public Class Results
 		Check4_Checked = False
 		If Check4.IsChecked = True Then Check4_Checked = True
 		SUBMESSAGE = "Results.SetUpPrintOptions"
+		If Err.Number Then ADDtoLOG()
+	End Sub
+	''' <summary>
+	''' Fills CourseData from the course lines of TagReader_Options.txt ("Course #", name, start,
+	''' finish, ...). Each entry drops the "Course #" field, so it starts with the course name and
+	''' its start time. UniteResults finds a TOTAL course's line, and its CombineNames flag, here.
+	''' </summary>
+	Private Sub FindCourseStarts()
+		If ERRORTRAP Then On Error Resume Next
+		ReDim CourseData(0)
+		If My.Computer.FileSystem.FileExists(PARENTPATH & "\TagReader_Options.txt") = False Then Exit Sub
+		Dim CourseFileNumber As Integer = FreeFile()
+		FileOpen(CourseFileNumber, PARENTPATH & "\TagReader_Options.txt", OpenMode.Input)
+		' The first line holds the print options.
+		If Not EOF(CourseFileNumber) Then CURRENT_LINE = LineInput(CourseFileNumber)
+		Do Until EOF(CourseFileNumber)
+			CURRENT_LINE = LineInput(CourseFileNumber)
+			StripToTab()
+			If InStr(1, BYTE0, "Course", CompareMethod.Text) <> 0 And CURRENT_LINE <> "" Then
+				ReDim Preserve CourseData(UBound(CourseData) + 1)
+				CourseData(UBound(CourseData)) = CURRENT_LINE
+			End If
+		Loop
+		FileClose(CourseFileNumber)
+		SUBMESSAGE = "Results.FindCourseStarts"
+		If Err.Number Then ADDtoLOG()
+	End Sub
+	''' <summary>
+	''' Prints the results of one course from its "Course  &lt;n&gt; ScoreSummary.txt", in ranked
+	''' order: all teams (ResultsType "Results"), the section winners ("Winners", the best team of
+	''' each category in Categories.txt) or each team's place in every category it may win
+	''' ("Categories"). Gross and penalty, finish time and names (from TagNums.txt) are included
+	''' as the INCLUDE menus say. CourseName, a course folder such as "Course 3", becomes
+	''' SelectedCourse; without it SelectedCourse is printed. The lines go to the printer through
+	''' the Printing module when Check2 ("Send to printer") is ticked, and otherwise to
+	''' "&lt;ResultsType&gt; Results.txt" in the course folder. For the rolling display
+	''' (ScrollRescoring) they go to SCROLLINGprint.txt in the layout ScrollWindowShow reads, and the
+	''' kind follows mnuCatResults_Checked. With Check4_Checked the course is scored as a criterion
+	''' course instead.
+	''' </summary>
+	Public Sub PrintThisCourse(Optional ByVal CourseName As String = "")
+		If ERRORTRAP Then On Error Resume Next
+		Dim Row As Integer, Cat As Integer, Total As Integer, Scored As Integer, Place1 As String
+		Dim Fields() As String
+		Dim Kind As String = ResultsType
+		Dim Title As String = " Results."
+		If CourseName <> "" Then SelectedCourse = CourseName
+		If SelectedCourse = "" Then Exit Sub
+		DIRNAME = SelectedCourse
+		LocalPath = SelectedCourse
+		If Check4_Checked Then
+			CriterionScore()
+			Exit Sub
+		End If
+		' A TOTAL course's summary is first rebuilt from its member courses. UniteResults leaves
+		' DIRNAME on the last member.
+		If Not UNITEDCOURSEMEMBERS Is Nothing Then UniteResults()
+		DIRNAME = SelectedCourse
+		Dim SummaryName As String = PARENTPATH & "\" & DIRNAME & "\Course  " & Mid(DIRNAME, 8) & " ScoreSummary.txt"
+		If My.Computer.FileSystem.FileExists(SummaryName) = False Then
+			If Not ScrollRescoring Then SPLASH(3000, "Defsound", "No results for " & DIRNAME & " yet. Score its tags first.")
+			Exit Sub
+		End If
+		' One entry per summary line, in the file's ranked order, from index 1.
+		Dim Team(0), Gross(0), Penalty(0), Net(0), Finish(0), Place(0), TeamClass(0), TeamCats(0), Names(0) As String
+		Dim SummaryFileNumber As Integer = FreeFile()
+		FileOpen(SummaryFileNumber, SummaryName, OpenMode.Input)
+		Do Until EOF(SummaryFileNumber)
+			' Team, "CRS n", gross, penalty, "  490 Points.", "Finish 14:01:34", tags. The
+			' " NUMBER OF LINES IS" trailer ends the list.
+			CURRENT_LINE = LineInput(SummaryFileNumber)
+			If Strings.Left(CURRENT_LINE, 3) = " NU" Then Exit Do
+			Fields = Split(CURRENT_LINE & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab, vbTab)
+			If Trim(Fields(0)) = "" Then Continue Do
+			Total += 1
+			ReDim Preserve Team(Total), Gross(Total), Penalty(Total), Net(Total), Finish(Total), Place(Total)
+			Team(Total) = Trim(Fields(0))
+			Gross(Total) = Fields(2)
+			Penalty(Total) = Fields(3)
+			Net(Total) = CStr(Val(Fields(4)))
+			' "Finish " and the tie mark "Equal " are both 6 characters and a space.
+			Finish(Total) = Trim(Mid(Fields(5), 7))
+			Place(Total) = CStr(Total)
+			' Equal net score and finish time share a place, marked "=".
+			If Total > 1 AndAlso Net(Total) = Net(Total - 1) AndAlso Finish(Total) = Finish(Total - 1) Then
+				Place(Total - 1) = Val(Place(Total - 1)) & "="
+				Place(Total) = Place(Total - 1)
+			End If
+		Loop
+		FileClose(SummaryFileNumber)
+		Scored = Total
+		' Teams of this course with no scored tag follow, unless hidden.
+		If mnuHideUnscored_Checked = False And ScrollRescoring = False And Kind = "Results" Then
+			UnscoredTeams()
+			DIRNAME = SelectedCourse
+			For Row = 1 To UBound(UNSCOREDTAGS)
+				Total += 1
+				ReDim Preserve Team(Total), Gross(Total), Penalty(Total), Net(Total), Finish(Total), Place(Total)
+				Team(Total) = Replace(Strings.Left(UNSCOREDTAGS(Row), 7), "_", "")
+				Net(Total) = "Not scored"
+			Next
+		End If
+		ReDim Preserve TeamClass(Total), TeamCats(Total), Names(Total)
+		' Categories.txt up to its first blank line. "MV,M" is category MV, whose teams may also
+		' win M. A category such as "(none)" gets no column.
+		ReDim CategoryFile(0), CategoryNames(0)
+		CatString = ""
+		If My.Computer.FileSystem.FileExists(PARENTPATH & "\Categories.txt") Then
+			READFILENUMBER = FreeFile()
+			FileOpen(READFILENUMBER, PARENTPATH & "\Categories.txt", OpenMode.Input)
+			Do Until EOF(READFILENUMBER)
+				CURRENT_LINE = LineInput(READFILENUMBER)
+				If CURRENT_LINE = "" Then Exit Do
+				ReDim Preserve CategoryFile(UBound(CategoryFile) + 1), CategoryNames(UBound(CategoryNames) + 1)
+				CategoryFile(UBound(CategoryFile)) = CURRENT_LINE
+				StripToComma()
+				If InStr(BYTE0, "(") Then BYTE0 = ""
+				CategoryNames(UBound(CategoryNames)) = BYTE0
+				CatString = CatString & vbTab & BYTE0
+			Loop
+			FileClose(READFILENUMBER)
+		End If
+		' TagNums.txt team lines: " TagID", team, class (category IDs, comma separated), course,
+		' names (comma separated), team name. TeamCats lists every category a team may win, as
+		' ",MSV,MV,M,".
+		ReDim TagNamesFile(0)
+		If My.Computer.FileSystem.FileExists(PARENTPATH & "\TagNums.txt") Then
+			READFILENUMBER = FreeFile()
+			FileOpen(READFILENUMBER, PARENTPATH & "\TagNums.txt", OpenMode.Input)
+			Do Until EOF(READFILENUMBER)
+				CURRENT_LINE = LineInput(READFILENUMBER)
+				If Strings.Left(CURRENT_LINE, 1) <> " " Then Continue Do
+				ReDim Preserve TagNamesFile(UBound(TagNamesFile) + 1)
+				TagNamesFile(UBound(TagNamesFile)) = CURRENT_LINE
+			Loop
+			FileClose(READFILENUMBER)
+		End If
+		For Row = 1 To Total
+			TeamCats(Row) = ","
+			' A part-course team such as "42(B)" is team 42.
+			Place1 = Split(Team(Row), "(")(0)
+			For Each TagLine As String In TagNamesFile
+				Fields = Split(TagLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab, vbTab)
+				If TagLine = "" OrElse Trim(Fields(1)) <> Place1 Then Continue For
+				If TeamClass(Row) = "" And Fields(2) <> "" Then
+					TeamClass(Row) = Fields(2)
+					For Each ClassID As String In Split(Fields(2), ",")
+						TeamCats(Row) = TeamCats(Row) & ClassID & ","
+						For Cat = 1 To UBound(CategoryFile)
+							If Split(CategoryFile(Cat), ",")(0) = ClassID Then TeamCats(Row) = TeamCats(Row) & CategoryFile(Cat) & ","
+						Next
+					Next
+				End If
+				If Names(Row) = "" Then Names(Row) = Replace(Fields(4), ",", ", ")
+				If Names(Row) = "" Then Names(Row) = Fields(5)
+			Next
+		Next
+		' The team's place among the teams that may win each category.
+		Dim CatPlace(Total, UBound(CategoryNames)) As String
+		For Cat = 1 To UBound(CategoryNames)
+			If CategoryNames(Cat) = "" Then Continue For
+			Place1 = ""
+			Dim CatCount As Integer = 0, PrevRow As Integer = 0
+			For Row = 1 To Scored
+				If InStr(TeamCats(Row), "," & CategoryNames(Cat) & ",") = 0 Then Continue For
+				CatCount += 1
+				CatPlace(Row, Cat) = CStr(CatCount)
+				' A tie for the overall place is a tie here too.
+				If Place(Row) = Place1 And InStr(Place(Row), "=") <> 0 Then CatPlace(Row, Cat) = CatPlace(PrevRow, Cat)
+				Place1 = Place(Row)
+				PrevRow = Row
+			Next
+		Next
+		If ScrollRescoring Then Kind = "Results" : If mnuCatResults_Checked Then Kind = "Categories"
+		ReDim WRITEFILE(0)
+		If ScrollRescoring And Kind = "Categories" Then
+			' Per category a heading, then for each team: finish, score, "Team<n>", "<cat>:  (<place>",
+			' and a names line.
+			HeaderLine2 = "Category results"
+			For Cat = 1 To UBound(CategoryNames)
+				If CategoryNames(Cat) = "" Then Continue For
+				LINECONTENTS = "Category " & CategoryNames(Cat) : Print2WriteFile()
+				For Row = 1 To Scored
+					If CatPlace(Row, Cat) = "" Then Continue For
+					LINECONTENTS = Finish(Row) & vbTab & Net(Row) & " Points." & vbTab & "Team" & Team(Row) & vbTab & CategoryNames(Cat) & ":  (" & CatPlace(Row, Cat) : Print2WriteFile()
+					LINECONTENTS = " " & vbTab & Names(Row) : Print2WriteFile()
+				Next
+			Next
+		ElseIf ScrollRescoring Then
+			' Place, score, gross, penalty, finish, team and its category places, then a names line.
+			HeaderLine2 = "All results"
+			For Row = 1 To Scored
+				LINECONTENTS = Place(Row) & vbTab & Net(Row) & vbTab & Gross(Row) & vbTab & Penalty(Row) & vbTab & Finish(Row) & vbTab & "Team " & Team(Row)
+				For Cat = 1 To UBound(CategoryNames)
+					If CategoryNames(Cat) <> "" Then LINECONTENTS = LINECONTENTS & vbTab & CatPlace(Row, Cat)
+				Next
+				Print2WriteFile()
+				LINECONTENTS = " " & vbTab & Names(Row) : Print2WriteFile()
+			Next
+		ElseIf Kind = "Categories" Then
+			' Overall place, team, score, then the team's place in each category column.
+			Title = " Category Results."
+			PrintCatFile()
+			For Row = 1 To Scored
+				LINECONTENTS = Place(Row) & vbTab & Team(Row)
+				If mnuGROSS_Checked Then LINECONTENTS = LINECONTENTS & vbTab & Gross(Row) & vbTab & Penalty(Row)
+				LINECONTENTS = LINECONTENTS & vbTab & Net(Row)
+				For Cat = 1 To UBound(CategoryNames)
+					LINECONTENTS = LINECONTENTS & vbTab & CatPlace(Row, Cat)
+				Next
+				If mnuNAMES_Checked Then LINECONTENTS = LINECONTENTS & vbTab & Names(Row)
+				Print2WriteFile()
+			Next
+		Else
+			' All results: place, team, [gross, penalty], score, [finish], class, [names]. Section
+			' winners: the category, then the same for the team(s) placed first in it.
+			HeaderLine2 = "Team #"
+			If mnuGROSS_Checked Then HeaderLine2 = HeaderLine2 & vbTab & "Gross" & vbTab & "Penalty"
+			HeaderLine2 = HeaderLine2 & vbTab & "Score"
+			If mnuFinishTime_Checked Then HeaderLine2 = HeaderLine2 & vbTab & "Finish"
+			HeaderLine2 = "Place" & vbTab & HeaderLine2 & vbTab & "Class"
+			If mnuNAMES_Checked Then HeaderLine2 = HeaderLine2 & vbTab & "Names"
+			Dim Columns(Total) As String
+			For Row = 1 To Total
+				Columns(Row) = Place(Row) & vbTab & Team(Row)
+				If mnuGROSS_Checked Then Columns(Row) = Columns(Row) & vbTab & Gross(Row) & vbTab & Penalty(Row)
+				Columns(Row) = Columns(Row) & vbTab & Net(Row)
+				If mnuFinishTime_Checked Then Columns(Row) = Columns(Row) & vbTab & Finish(Row)
+				Columns(Row) = Columns(Row) & vbTab & TeamClass(Row)
+				If mnuNAMES_Checked Then Columns(Row) = Columns(Row) & vbTab & Names(Row)
+			Next
+			If Kind = "Winners" Then
+				Title = " Section Winners."
+				HeaderLine2 = "Section" & vbTab & HeaderLine2
+				For Cat = 1 To UBound(CategoryNames)
+					If CategoryNames(Cat) = "" Then Continue For
+					For Row = 1 To Scored
+						If CatPlace(Row, Cat) = "1" Then LINECONTENTS = CategoryNames(Cat) & vbTab & Columns(Row) : Print2WriteFile()
+					Next
+				Next
+			Else
+				For Row = 1 To Total
+					LINECONTENTS = Columns(Row) : Print2WriteFile()
+				Next
+			End If
+		End If
+		HeaderLine1 = vbTab & DIRNAME & Title
+		If ScrollRescoring Then
+			WRITEFILENUMBER = FreeFile()
+			FileOpen(WRITEFILENUMBER, PARENTPATH & "\SCROLLINGprint.txt", OpenMode.Output)
+			Print(WRITEFILENUMBER, HeaderLine1 & vbCrLf & HeaderLine2 & vbCrLf)
+			For Row = 1 To UBound(WRITEFILE)
+				Print(WRITEFILENUMBER, WRITEFILE(Row) & vbCrLf)
+			Next
+			FileClose(WRITEFILENUMBER)
+		ElseIf Check2.IsChecked Then
+			' Every page starts with the title, page number, column headings and a blank line. With
+			' "Auto" lines per page, only the first page has them.
+			ReDim DEBUGPRINTLINES(0)
+			ReDim PRINTBUFFER(0)
+			STORERESULTS = True
+			ExtraLines = 3
+			Dim PageLines As Integer = CInt(Val(LinesPerPage))
+			TotalPages = 1
+			If PageLines > ExtraLines Then TotalPages = CInt(Math.Ceiling(UBound(WRITEFILE) / (PageLines - ExtraLines)))
+			PageCount = 0
+			LineCount = 0
+			For Row = 1 To UBound(WRITEFILE)
+				If LineCount = 0 Then
+					PageCount += 1
+					SENDPRINT(HeaderLine1 & vbTab & vbTab & "PAGE " & PageCount & " of " & TotalPages)
+					SENDPRINT(HeaderLine2)
+					SENDPRINT("")
+					LineCount = ExtraLines
+				End If
+				SENDPRINT(WRITEFILE(Row))
+				LineCount += 1
+				If PageLines > ExtraLines And LineCount >= PageLines And Row < UBound(WRITEFILE) Then
+					NEXTPAGE()
+					LineCount = 0
+				End If
+			Next
+			ENDPRINT()
+			DoDummyPrint()
+		Else
+			SaveFileName = PARENTPATH & "\" & DIRNAME & "\" & Kind & " Results.txt"
+			WRITEFILENUMBER = FreeFile()
+			FileOpen(WRITEFILENUMBER, SaveFileName, OpenMode.Output)
+			Print(WRITEFILENUMBER, HeaderLine1 & vbCrLf & HeaderLine2 & vbCrLf & vbCrLf)
+			For Row = 1 To UBound(WRITEFILE)
+				Print(WRITEFILENUMBER, WRITEFILE(Row) & vbCrLf)
+			Next
+			FileClose(WRITEFILENUMBER)
+			SPLASH(3000, "Defsound", "Not sent to the printer. Results saved in " & SaveFileName)
+		End If
+		SUBMESSAGE = "Results.PrintThisCourse"
+		If Err.Number Then ADDtoLOG()
+	End Sub
+	''' <summary>
+	''' Prints "Criterion Results.txt", which CriterionScore has just written in the course folder,
+	''' breaking pages at LinesPerPage.
+	''' </summary>
+	Private Sub SendToPrinter()
+		If ERRORTRAP Then On Error Resume Next
+		Dim PageLines As Integer = CInt(Val(LinesPerPage))
+		ReDim DEBUGPRINTLINES(0)
+		ReDim PRINTBUFFER(0)
+		STORERESULTS = True
+		Dim CriterionFileNumber As Integer = FreeFile()
+		FileOpen(CriterionFileNumber, PARENTPATH & "\" & DIRNAME & "\Criterion Results.txt", OpenMode.Input)
+		Do Until EOF(CriterionFileNumber)
+			SENDPRINT(LineInput(CriterionFileNumber))
+			LineCount += 1
+			If PageLines > 0 And LineCount >= PageLines And Not EOF(CriterionFileNumber) Then
+				NEXTPAGE()
+				PageCount += 1
+				LineCount = 0
+			End If
+		Loop
+		FileClose(CriterionFileNumber)
+		ENDPRINT()
+		DoDummyPrint()
+		SUBMESSAGE = "Results.SendToPrinter"
 		If Err.Number Then ADDtoLOG()
 	End Sub
 	Private Sub Form_UnloadHandler(sender As Object, e As EventArgs) Handles Me.Closed
@@ -1154,7 +1519,7 @@ Public Class Results
 	''' <summary>
 	''' Scores a criterion course. For each punch it averages the seconds after PUNCHREFERENCETIME
 	''' over the tag files that recorded it. Each team's seconds early at every punch are then
-	''' summed into "Net Seconds Early". The list item used is the one at the shared index N.
+	''' summed into "Net Seconds Early". The course is SelectedCourse, as PrintThisCourse set it.
 	''' </summary>
 	Public Sub CriterionScore()
 		If ERRORTRAP Then On Error Resume Next
@@ -1163,7 +1528,7 @@ Public Class Results
 		Dim Temp As String, FileOnly As String
 		Dim MyA() As Long
 		Dim MyB() As Integer
-		DIRNAME = List1.Items(N).ToString
+		DIRNAME = SelectedCourse
 		DoesDirectoryExist()
 		If DIREXISTS = False Then Exit Sub
 		ReDim tagList(0)
@@ -1365,7 +1730,7 @@ Public Class Results
 		Do Until EOF(ReadFileNumber)
 			CatLine = LineInput(ReadFileNumber)
 			CURRENT_LINE = CatLine
-			If Left(CURRENT_LINE, 1) = " " Then
+			If Strings.Left(CURRENT_LINE, 1) = " " Then
 				GetDelimitedText()
 				TeamString = BYTE0
 				Strip1Tab()
@@ -1377,17 +1742,17 @@ Public Class Results
 				If MyList <> "" And InStr(1, DIRNAME, " " & CatString, CompareMethod.Text) <> 0 And CatString <> "" Then
 					' A CHAIN category expands through its COMBOLINKS line into one entry per
 					' linked field, up to an empty field or one starting with "=".
-					If UCase(Left(CatString, 5)) = "CHAIN" Then
+					If UCase(Strings.Left(CatString, 5)) = "CHAIN" Then
 						For I = 1 To UBound(COMBOLINKS)
 							CURRENT_LINE = COMBOLINKS(I)
 							Strip1Tab()
 							If BYTE0 = CatString Then
 								Do
 									Strip1Tab()
-									If BYTE0 = "" Or Left(BYTE0, 1) = "=" Then Exit Do
+									If BYTE0 = "" Or Strings.Left(BYTE0, 1) = "=" Then Exit Do
 									' The tag is padded with underscores to 7 characters, so tag
 									' "1234" and team 17 give "1234___ 17".
-									NewTag = Left(MyList & "_________", 7) & " " & TeamString & "(" & BYTE0 & ")"
+									NewTag = Strings.Left(MyList & "_________", 7) & " " & TeamString & "(" & BYTE0 & ")"
 									ReDim Preserve UNSCOREDTAGS(UBound(UNSCOREDTAGS) + 1)
 									UNSCOREDTAGS(UBound(UNSCOREDTAGS)) = NewTag
 									LineString = LineString & NewTag & vbCrLf
@@ -1395,7 +1760,7 @@ Public Class Results
 							End If
 						Next
 					Else
-						NewTag = Left(MyList & "_________", 7) & " " & TeamString
+						NewTag = Strings.Left(MyList & "_________", 7) & " " & TeamString
 						ReDim Preserve UNSCOREDTAGS(UBound(UNSCOREDTAGS) + 1)
 						UNSCOREDTAGS(UBound(UNSCOREDTAGS)) = NewTag
 						LineString = LineString & NewTag & vbCrLf
@@ -1415,7 +1780,7 @@ Public Class Results
 			NewTag = UNSCOREDTAGS(I)
 			' The second name drops the space at position 8, so "1234___ 17" is also looked for as
 			' "1234___17.txt".
-			FullTag = Left(NewTag, 7) & Right(NewTag, Len(NewTag) - 8) & ".txt"
+			FullTag = Strings.Left(NewTag, 7) & Right(NewTag, Len(NewTag) - 8) & ".txt"
 			NewTag = NewTag & ".txt"
 			KeepFileName = NewTag
 			If My.Computer.FileSystem.FileExists(PARENTPATH & "\ScoredTags\" & KeepFileName) Then
@@ -1549,7 +1914,7 @@ Public Class Results
 			MyI = InStrRev(DIRNAME, vbTab, , CompareMethod.Text)
 			If MyI Then
 				If InStr(UCase(DIRNAME), "COMBINENAMES", CompareMethod.Text) Then
-					DIRNAME = Left(DIRNAME, MyI - 1)
+					DIRNAME = Strings.Left(DIRNAME, MyI - 1)
 				End If
 			End If
 			files = System.IO.Directory.GetFiles(PARENTPATH)
@@ -1564,7 +1929,7 @@ Public Class Results
 				FullFileName = Replace(AnsiFileName, "Course ", "Course  ", , 1, CompareMethod.Text)
 				FullFileName = DIRNAME & "\" & FullFileName
 				MyI = InStrRev(DIRNAME, "\", , CompareMethod.Text)
-				DoThisFileName = Left(DIRNAME, MyI - 1)
+				DoThisFileName = Strings.Left(DIRNAME, MyI - 1)
 			Else
 				AnsiFileName = "Course  " & DIRNAME & " ScoreSummary.txt"
 				FullFileName = PARENTPATH & "\Course " & DIRNAME & "\" & AnsiFileName
@@ -1616,7 +1981,7 @@ Public Class Results
 				If FILEOPENED Then
 					Do Until EOF(READFILENUMBER)
 						CURRENT_LINE = LineInput(READFILENUMBER)
-						If Left(CURRENT_LINE, 1) = " " Then
+						If Strings.Left(CURRENT_LINE, 1) = " " Then
 							GetDelimitedText()
 							BYTE2 = BYTE0
 							GetDelimitedText()
@@ -1631,7 +1996,7 @@ Public Class Results
 								If BYTE5 = "" Then Exit Do
 								MyI = InStr(BYTE5, ",", CompareMethod.Text)
 								If MyI Then
-									BYTE4 = Left(BYTE5, MyI - 1)
+									BYTE4 = Strings.Left(BYTE5, MyI - 1)
 									BYTE5 = Right(BYTE5, Len(BYTE5) - MyI)
 								Else
 									BYTE4 = BYTE5
@@ -1650,7 +2015,7 @@ Public Class Results
 							Loop
 							ReDim Preserve TagnumFile(UBound(TagnumFile) + 1)
 							If BYTE6 <> "" Then
-								BYTE6 = Left(BYTE6, Len(BYTE6) - 1)
+								BYTE6 = Strings.Left(BYTE6, Len(BYTE6) - 1)
 								TagnumFile(UBound(TagnumFile)) = BYTE2 & vbTab & BYTE6
 							Else
 								TagnumFile(UBound(TagnumFile)) = BYTE2
@@ -1666,7 +2031,7 @@ Public Class Results
 						DoThisTagNum = Right(FileEntry, Len(FileEntry) - MyI)
 						' Only per-team files whose name starts with a digit are read. Their first
 						' line carries "Tag ID =" and their second line carries the team name.
-						If IsCharNumber(Left(DoThisTagNum, 1)) Then
+						If IsCharNumber(Strings.Left(DoThisTagNum, 1)) Then
 							SummaryFileNumber = FreeFile()
 							FileOpen(SummaryFileNumber, FileEntry, OpenMode.Input)
 							CURRENT_LINE = LineInput(SummaryFileNumber)
@@ -1676,7 +2041,7 @@ Public Class Results
 								' "Tag ID =". "Tag ID = 1234" gives "1234", cut to 4 characters.
 								' Tags are matched on these 4 characters throughout.
 								LineIsNumber = Right(CURRENT_LINE, Len(CURRENT_LINE) - TagIdPos - 8)
-								LineIsNumber = Left(LineIsNumber, 4)
+								LineIsNumber = Strings.Left(LineIsNumber, 4)
 							Else
 								LineIsNumber = ""
 							End If
@@ -1688,7 +2053,7 @@ Public Class Results
 									BYTE5 = ""
 									For counter As Integer = 1 To UBound(TagnumFile)
 										Dim OneLine As String = TagnumFile(counter)
-										If Left(OneLine, 4) = LineIsNumber Then
+										If Strings.Left(OneLine, 4) = LineIsNumber Then
 											' Dropping 5 characters removes the 4-character tag
 											' and the tab that follows it, which leaves the joined
 											' category lines.
@@ -1714,7 +2079,7 @@ Public Class Results
 						' The " NU" line is the " NUMBER OF LINES IS" trailer written at the end
 						' of this routine. Reading stops there, so a previous merged summary can
 						' be read back as a member.
-						If Left(CURRENT_LINE, 3) = " NU" Then Exit Do
+						If Strings.Left(CURRENT_LINE, 3) = " NU" Then Exit Do
 						ReDim Preserve SavingCourse(UBound(SavingCourse) + 1)
 						StripToTab()
 						SavingCourse(UBound(SavingCourse)).TeamNum = BYTE0
@@ -1743,13 +2108,13 @@ Public Class Results
 							SavingCourse(UBound(SavingCourse)).pathName = DIRNAME
 						End If
 						For TagIndex = 1 To UBound(TagAndNames)
-							If Left(TagAndNames(TagIndex), 4) = Left(SavingCourse(UBound(SavingCourse)).tagString, 4) Then
+							If Strings.Left(TagAndNames(TagIndex), 4) = Strings.Left(SavingCourse(UBound(SavingCourse)).tagString, 4) Then
 								MyI = InStr(BYTE2, vbTab, CompareMethod.Binary)
 								If MyI = 0 Then
 									SavingCourse(UBound(SavingCourse)).nameString = Right(TagAndNames(TagIndex), Len(TagAndNames(TagIndex)) - 5)
 								Else
 									TagPath = Right(BYTE2, Len(BYTE2) - MyI)
-									TagPath = Left(BYTE2, MyI - 1)
+									TagPath = Strings.Left(BYTE2, MyI - 1)
 									TagPath = Right(TagPath, Len(TagPath) - 5)
 									SavingCourse(UBound(SavingCourse)).nameString = TagPath
 									TagPath = Right(BYTE2, Len(BYTE2) - MyI)
@@ -1771,7 +2136,7 @@ Public Class Results
 							For SaveIndex = 1 To UBound(SavingCourse)
 								BYTE4 = SavingCourse(SaveIndex).nameString
 								MyI = InStr(BYTE4, vbTab, CompareMethod.Text)
-								If MyI <> 0 And CombineNames = True Then BYTE4 = Left(BYTE4, MyI - 1)
+								If MyI <> 0 And CombineNames = True Then BYTE4 = Strings.Left(BYTE4, MyI - 1)
 								If BYTE4 = LookForThisTagname And CombineNames = True Then
 									SavingCourse(SaveIndex).grosS = Val(SavingCourse(SaveIndex).grosS) + Val(HoldingCourse(HoldIndex).grosS)
 									SavingCourse(SaveIndex).penalTy = Val(SavingCourse(SaveIndex).penalTy) + Val(HoldingCourse(HoldIndex).penalTy)
@@ -1990,7 +2355,7 @@ Public Class Results
 		' pd is local and discarded. It is used only to see whether the printer accepts the
 		' orientation.
 		Dim pd As New System.Drawing.Printing.PrintDocument()
-		Dim myDefaultPrinter As String = MyPrinter
+		Dim myDefaultPrinter As String = RogaineID.MyPrinter
 		pd.PrinterSettings.PrinterName = myDefaultPrinter
 		Dim ProblemWithPrinter As String = ""
 		Try
