@@ -83,7 +83,9 @@ Module Printing
         If FontName = "" Then FontName = "Lucida Console"
         Dim FontSize As Single = CSng(Val(LocalFontSize))
         If FontSize <= 0 Then FontSize = 10
-        Dim Margin As Integer = CInt(Val(MyMargin))
+        ' 12 is the WPFMargin that RogaineID.PrinterDefaults writes to WPF_Print_Options.txt.
+        Dim Margin As Integer = 12
+        If MyMargin <> "" Then Margin = CInt(Val(MyMargin))
         Dim PageLines As Integer = CInt(Val(LinesPerPage))
         Dim PrintJob As Action =
             Sub()

@@ -527,6 +527,7 @@ Public Class Results
 		End If
 		' A TOTAL course's summary is first rebuilt from its member courses. UniteResults leaves
 		' DIRNAME on the last member.
+		If CourseData Is Nothing Then FindCourseStarts()
 		If Not UNITEDCOURSEMEMBERS Is Nothing Then UniteResults()
 		DIRNAME = SelectedCourse
 		Dim SummaryName As String = PARENTPATH & "\" & DIRNAME & "\Course  " & Mid(DIRNAME, 8) & " ScoreSummary.txt"
@@ -655,7 +656,7 @@ Public Class Results
 				LINECONTENTS = "Category " & CategoryNames(Cat) : Print2WriteFile()
 				For Row = 1 To Scored
 					If CatPlace(Row, Cat) = "" Then Continue For
-					LINECONTENTS = Finish(Row) & vbTab & Net(Row) & " Points." & vbTab & "Team" & Team(Row) & vbTab & CategoryNames(Cat) & ":  (" & CatPlace(Row, Cat) : Print2WriteFile()
+					LINECONTENTS = Finish(Row) & vbTab & Net(Row) & " points." & vbTab & "Team" & Team(Row) & vbTab & CategoryNames(Cat) & ":  (" & CatPlace(Row, Cat) : Print2WriteFile()
 					LINECONTENTS = " " & vbTab & Names(Row) : Print2WriteFile()
 				Next
 			Next
@@ -1696,7 +1697,7 @@ Public Class Results
 		LineCount = 0
 		PageCount = 0
 		ExtraLines = 3
-		Dim PageTotal As Integer = Math.Ceiling((UBound(WRITEFILE) + 1) / Val(LinesPerPage) - ExtraLines) ' The count from 0 has to be corrected to a count from 1.
+		Dim PageTotal As Integer = Math.Ceiling((UBound(WRITEFILE) + 1) / (Val(LinesPerPage) - ExtraLines)) ' The count from 0 has to be corrected to a count from 1.
 		TotalPages = Int(PageTotal * -1) * -1
 		HeaderLine1 = vbTab & DIRNAME & " Results." & vbTab & vbTab & "PAGE " & Str(PageCount + 1) & " of " & Str(TotalPages)
 		' THIS CORRECTS LINES-COUNT FOR 1 ROW OF HEADERS.
