@@ -133,7 +133,7 @@ Module Printing
                         PrintJob()
                     Catch ex As Exception
                         ' The error log belongs to the window thread.
-                        System.Windows.Application.Current.Dispatcher.BeginInvoke(New Action(
+                        System.Windows.Application.Current?.Dispatcher.BeginInvoke(New Action(
                             Sub()
                                 SUBMESSAGE = "Printing.ENDPRINT print thread: " & ex.Message
                                 ADDtoLOG()
