@@ -1503,12 +1503,12 @@ Public Class BasicReader
         RESULT_S.Show()
 
         RESULT_S.MnuWinners_Click() ' just for winners list
-        RESULT_S.PrintThisCourse()
+        RESULT_S.PrintThisCourse(CourseToPrint)
         Beep()
 
         RESULT_S.MnuAllResults_Click()
 
-        RESULT_S.PrintThisCourse()
+        RESULT_S.PrintThisCourse(CourseToPrint)
         Beep()
 
         Label24.Content = ("")

@@ -487,7 +487,7 @@ Partial Public Class ReadTags
             ' ScrollRescoring is true only while PrintThisCourse runs for the scroll display.
             ScrollRescoring = True
             Check4_Checked = False
-            PrintThisCourse()
+            RESULT_S.PrintThisCourse(DIRNAME)
             PrinterCalled = False
             ScrollRescoring = False
             SPEAK("ding")
