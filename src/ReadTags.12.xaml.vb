@@ -10,7 +10,7 @@ Partial Public Class ReadTags
         Printing.MyOrientation = "Portrait"
 
         Try
-            If FormPaperSize = "Letter" Then Printing.MyPaperSize = "Leter"
+            If FormPaperSize = "Letter" Then Printing.MyPaperSize = "Letter"
             If FormPaperSize = "A5" Then Printing.MyPaperSize = "A5"
             If FormPaperSize = "A3" Then Printing.MyPaperSize = "A3"
             If FormOrientation = "Landscape" Then Printing.MyOrientation = "Landscape"
