@@ -180,7 +180,7 @@ Partial Public Class RogaineID
         Label1.Visibility = Visibility.Visible
         DoEvents()
     End Sub
-    Private Sub RogaineID_Closing() Handles Me.Closing
+    Private Sub RogaineID_Closing()
         'Me=RogaineID
         Dim FormToClose As String
         FormToClose = CALLINGFORM.Name.ToString
@@ -202,11 +202,10 @@ Partial Public Class RogaineID
             End If
         End If
         Dim AllForms(0) As Object
-        ' The test on FormToClose is the same for every window. Either every other window with a
-        ' non-empty Name closes, or none do. This window is closing already and cannot be closed
-        ' again from its Closing event.
+        ' The test on FormToClose is the same for every window. Either every window with a
+        ' non-empty Name closes, or none do.
         For Each Form As Window In Application.Current.Windows
-            If Len(Form.Name.ToString) <> 0 And Strings.Left(FormToClose, 3) = "WPF" And Form IsNot Me Then Form.Close()
+            If Len(Form.Name.ToString) <> 0 And Strings.Left(FormToClose, 3) = "WPF" Then Form.Close()
         Next
     End Sub
     Private Sub ReportErors()
