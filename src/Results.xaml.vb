@@ -771,12 +771,11 @@ Public Class Results
 		If Err.Number Then ADDtoLOG()
 	End Sub
 	''' <summary>
-	''' Prints "Criterion Results.txt", which CriterionScore has just written in the course folder,
-	''' breaking pages at LinesPerPage.
+	''' Prints "Criterion Results.txt", which CriterionScore has just written in the course folder.
+	''' ENDPRINT breaks the pages at LinesPerPage.
 	''' </summary>
 	Private Sub SendToPrinter()
 		If ERRORTRAP Then On Error Resume Next
-		Dim PageLines As Integer = CInt(Val(LinesPerPage))
 		ReDim DEBUGPRINTLINES(0)
 		ReDim PRINTBUFFER(0)
 		STORERESULTS = True
@@ -784,12 +783,6 @@ Public Class Results
 		FileOpen(CriterionFileNumber, PARENTPATH & "\" & DIRNAME & "\Criterion Results.txt", OpenMode.Input)
 		Do Until EOF(CriterionFileNumber)
 			SENDPRINT(LineInput(CriterionFileNumber))
-			LineCount += 1
-			If PageLines > 0 And LineCount >= PageLines And Not EOF(CriterionFileNumber) Then
-				NEXTPAGE()
-				PageCount += 1
-				LineCount = 0
-			End If
 		Loop
 		FileClose(CriterionFileNumber)
 		ENDPRINT()
