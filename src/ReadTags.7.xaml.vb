@@ -96,9 +96,9 @@ Skip3:  STORERESULTS = TemporarySTORE
             ShortName = System.IO.Path.GetFileName(foundFile)
             If InStr(ShortName, "ScoreSummary", CompareMethod.Text) <> 0 Then Continue For
             ' Same file with the same date as recorded: already scored.
-            If Array.IndexOf(ScoredFileDate, DIRNAME & "\" & ShortName & vbTab & System.IO.File.GetLastWriteTime(foundFile).ToString) > 0 Then Continue For
+            If Array.IndexOf(ScoredFileDate, ScoredFileStamp(DIRNAME, foundFile)) > 0 Then Continue For
             ' The tag number is the 4 characters before ".txt", as UpdateScoredFile reads it.
-            TagNumber = Microsoft.VisualBasic.Left(Right(ShortName, 8), 4)
+            TagNumber = Strings.Left(Right(ShortName, 8), 4)
             If RESCORETAGS = "" Then RESCORETAGS = ","
             If InStr(RESCORETAGS, "," & TagNumber & ",") = 0 Then RESCORETAGS = RESCORETAGS & TagNumber & ","
         Next
@@ -123,11 +123,16 @@ Skip1:  SUBMESSAGE = "ReadTags.ScanThisCourse"
         For Each foundFile As String In System.IO.Directory.GetFiles(PARENTPATH & "\" & CourseDir, "*.txt")
             If InStr(System.IO.Path.GetFileName(foundFile), "ScoreSummary", CompareMethod.Text) <> 0 Then Continue For
             ReDim Preserve ScoredFileDate(UBound(ScoredFileDate) + 1)
-            ScoredFileDate(UBound(ScoredFileDate)) = CourseDir & "\" & System.IO.Path.GetFileName(foundFile) & vbTab & System.IO.File.GetLastWriteTime(foundFile).ToString
+            ScoredFileDate(UBound(ScoredFileDate)) = ScoredFileStamp(CourseDir, foundFile)
         Next
         SUBMESSAGE = "ReadTags.UpdateScoredFileDates"
         If Err.Number <> 0 Then ADDtoLOG()
     End Sub
+
+    ' A ScoredFileDate entry: "Course 3\<file name>", a tab, and the file's last write time.
+    Private Function ScoredFileStamp(CourseDir As String, FoundFile As String) As String
+        Return CourseDir & "\" & System.IO.Path.GetFileName(FoundFile) & vbTab & System.IO.File.GetLastWriteTime(FoundFile).ToString
+    End Function
 
     Private Sub ScrollWindowShow()
         If (ERRORTRAP = True) Then On Error Resume Next
