@@ -22,7 +22,6 @@ Public Class Display
     Public EndOfScore As Integer            ' last line of the score listing, set by ReadTags.ShowScore
     Public Shared ReadTagsObject As Object  ' the ReadTags window whose punches EDIT.. changes; Nothing once it closes
     Private Shared MyCallingForm As Object
-    Private MyNewTitle As String
     Private ChosenLine As Integer = -1      ' List1 index of the red (chosen) line, -1 for none
 
     ''' <summary>
@@ -41,10 +40,9 @@ Public Class Display
 
     Public Property NewTitle As String
         Get
-            Return MyNewTitle
+            Return Title
         End Get
         Set(value As String)
-            MyNewTitle = value
             Title = value
         End Set
     End Property
