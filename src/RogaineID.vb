@@ -392,6 +392,7 @@ Partial Public Class RogaineID
                 ' Once the header is no longer "Point to an existing Folder...", the Point item
                 ' takes its "go back" branch.
                 MnuWorkspacePoint.Header = "Point to " & NewEventName
+                RootEventPath = PARENTPATH
                 MnuWorkspacePoint.IsEnabled = False
             End If
             '    And port this to any Reader that may EVER be able to use it.
@@ -488,7 +489,7 @@ Partial Public Class RogaineID
                 FileClose(FILENUMBER)
             End If
         Else
-            ' go back to original setting. EXEDIR.
+            ' go back to the event folder that ReturnFromEventFolder made.
             MnuWorkspacePoint.IsEnabled = False
             MnuWorkspaceOld.IsEnabled = True
             CloseTheCallingform()

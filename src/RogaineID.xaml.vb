@@ -88,6 +88,14 @@ Partial Public Class RogaineID
             Exit Sub
         End If
         LoadWorkspace()
+        ' Reader_Settings.txt line 7 holds the print thread setting (OPTIONS... Print thread...); without it the thread is on.
+        PrintThreadEnabled = True
+        If My.Computer.FileSystem.FileExists(PARENTPATH & "\Reader_Settings.txt") Then
+            Dim ReaderSettings() As String = IO.File.ReadAllLines(PARENTPATH & "\Reader_Settings.txt")
+            If UBound(ReaderSettings) >= 6 Then PrintThreadEnabled = (ReaderSettings(6) <> "PrintThreadEnabled = False")
+        End If
+        MnuThreadEnabled.IsChecked = PrintThreadEnabled
+        MnuThreadEnabled.Header = If(PrintThreadEnabled, "ENABLED", "ENABLE")
 
         ' Screen_Options.txt holds "ScreenMag=<factor>". Without it the factor is 1.
         SCREENMAG = 1
@@ -262,6 +270,8 @@ Partial Public Class RogaineID
             Print(FILEOUT, NewLine)
         Next
         FileClose(FILEOUT)
+        ' These entries are in the log now; Form1_Unload writes only those logged after them.
+        ReDim ERRLOG(0)
         ' Set before the MsgBox so that Form_Activate, when the box closes, only refocuses and
         ' skips the rest.
         MESSAGEACTIVE = True
