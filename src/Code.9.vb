@@ -120,7 +120,7 @@ Partial Module Code
         If PRINTDEBUG = False And ROLLINGDISPLAY = False Then Exit Sub
         OpenWriteFile("DEBUGPrint.txt")
         For L = 1 To UBound(DEBUGPRINTLINES)
-            Print(WRITEFILENUMBER, DEBUGPRINTLINES(L))
+            PrintLine(WRITEFILENUMBER, DEBUGPRINTLINES(L))
         Next L
         FileClose(WRITEFILENUMBER)
 

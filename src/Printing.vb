@@ -68,13 +68,15 @@ Module Printing
     ''' empties it. Tabs step 8 characters. A page ends after LinesPerPage lines ("Auto" fills the
     ''' page), when the page is full, or at NEXTPAGE. With PrintThreadEnabled the job runs on its
     ''' own thread with copies of the lines and settings, so callers can refill the buffer at once.
+    ''' A queued string that holds line breaks prints as one line for each. With ReadTags'
+    ''' ShowPrintSpeed the time the job took is written to PrintSpeed.txt in the event folder.
     ''' Returns 0 when printed or handed to the print thread, 1 when printing failed.
     ''' </summary>
     Public Function ENDPRINT() As Integer
         PrinterCalled = True
         ' A dummy print (PRINTDEBUG) leaves nothing here: DoDummyPrint writes its lines instead.
         If UBound(PRINTBUFFER) < 1 Then Return 0
-        Dim Lines() As String = PRINTBUFFER
+        Dim Lines() As String = Split(Replace(Replace(Join(PRINTBUFFER, vbLf), vbCrLf, vbLf), vbCr, vbLf), vbLf)
         ReDim PRINTBUFFER(0)
         Dim PrinterName As String = RogaineID.MyPrinter
         Dim Landscape As Boolean = (MyOrientation = "Landscape")
@@ -87,8 +89,11 @@ Module Printing
         Dim Margin As Integer = 12
         If MyMargin <> "" Then Margin = CInt(Val(MyMargin))
         Dim PageLines As Integer = CInt(Val(LinesPerPage))
+        Dim SpeedFile As String = ""
+        If ReadTags.ShowPrintSpeed Then SpeedFile = PARENTPATH & "\PrintSpeed.txt"
         Dim PrintJob As Action =
             Sub()
+                Dim Watch As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
                 Using Doc As New System.Drawing.Printing.PrintDocument(), PrintFont As New System.Drawing.Font(FontName, FontSize)
                     Doc.DocumentName = "RogaineSCORE"
                     If PrinterName <> "" Then Doc.PrinterSettings.PrinterName = PrinterName
@@ -124,6 +129,7 @@ Module Printing
                         End Sub
                     Doc.Print()
                 End Using
+                If SpeedFile <> "" Then System.IO.File.WriteAllText(SpeedFile, "Elapsed time to print the last file: " & Watch.Elapsed.TotalSeconds.ToString("0.00") & " seconds" & vbCrLf)
             End Sub
 
         If PrintThreadEnabled Then

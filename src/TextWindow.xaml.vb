@@ -154,7 +154,7 @@ Public Class TextWindow
         Dim X As String
         Dim S As String = Text1.Text
         Dim NewLine As String = Chr(13) & Chr(10)
-        ' Sends one line per CR LF; empty text sends no lines, but ENDPRINT still runs.
+        ' Sends one line per CR LF, dropping both; empty text sends no lines, but ENDPRINT still runs.
         While S <> ""
             Ipos = InStr(S, NewLine)
             If Ipos = 0 Then
@@ -162,7 +162,7 @@ Public Class TextWindow
                 S = ""
             Else
                 X = Strings.Left(S, Ipos - 1)
-                S = Right(S, Len(S) - Ipos)
+                S = Right(S, Len(S) - Ipos - 1)
             End If
             SENDPRINT(X)
         End While
