@@ -208,6 +208,8 @@ Public Class BasicReader
         End If
         Label13.Visibility = System.Windows.Visibility.Visible
         Label13Contents()
+        Command8.Visibility = Visibility.Hidden
+        Command9.Visibility = Visibility.Visible
         SUBMESSAGE = "BasicReader.Command8_Click"
         If Err.Number Then ADDtoLOG()
     End Sub
@@ -420,6 +422,8 @@ Public Class BasicReader
         Label13.Visibility = System.Windows.Visibility.Hidden ' progress text box
         Label10.Visibility = System.Windows.Visibility.Visible
         Label25.Visibility = System.Windows.Visibility.Visible
+        Command9.Visibility = Visibility.Hidden
+        Command8.Visibility = Visibility.Visible
         SUBMESSAGE = "BasicReader.Command9_Click"
         If Err.Number Then ADDtoLOG()
     End Sub
@@ -499,8 +503,8 @@ Public Class BasicReader
         Dim ANSWER As String = ""
         Dim ITCONTROL As Integer
 
-        FOUND = FileIO.FileSystem.FileExists("NamesOptions.txt") 'is the path declared?
-        SEENMODS = FileIO.FileSystem.FileExists("AutoTag_Options.txt") 'is the path declared?
+        FOUND = FileIO.FileSystem.FileExists(PARENTPATH & "\NamesOptions.txt") 'is the path declared?
+        SEENMODS = FileIO.FileSystem.FileExists(PARENTPATH & "\AutoTag_Options.txt") 'is the path declared?
         ' NamesOptionsFile(0) stays empty and file lines go in from index 1, so file line n is
         ' NamesOptionsFile(n).
         ReDim NamesOptionsFile(0)
@@ -788,6 +792,7 @@ Public Class BasicReader
                     RogaineID.DoEvents()
                     TEAM_TAG_NUMBERS.Command1_Click()
                     RogaineID.DoEvents()
+                    CALLINGFORM = READ_TAGS
                     RogaineID.OpenForm = "WPFBasicReader"
                     ' After a refresh, AutoTag_Options.txt always says Keep Existing = TRUE with
                     ' the chosen tags-per-team line, so the next refresh keeps the existing tags.
