@@ -368,6 +368,7 @@ Partial Public Class TeamTagNumbers
         If ERRORTRAP Then On Error Resume Next
         Dim C As String
         Dim D As String
+        Dim Line1, Line2 As String 'the raw file's lines, not the window's NamesOptions.txt lines
 
         ' Now is used unless the event reference gives a non-empty line. TIMESHIFT is added in
         ' seconds.
