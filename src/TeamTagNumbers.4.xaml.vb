@@ -83,7 +83,7 @@ Partial Public Class TeamTagNumbers
             Err.Clear()
         End If
 
-        READLINE = Dir("AutoTag_Options.txt")
+        READLINE = Dir(PARENTPATH & "\AutoTag_Options.txt")
         If READLINE <> "AutoTag_Options.txt" Then
         Else
             'READ THE FILE:
@@ -769,7 +769,7 @@ C1195:  Next I
             ' Removing AutoTag_Options.txt means PrintList no longer finds the "TWO" option after
             ' live allocation stops.
             path1 = PARENTPATH & "\AutoTag_Options.txt"
-            fd = Dir("AutoTag_Options.txt")     '00801150 
+            fd = Dir(path1)     '00801150 
             If fd = "AutoTag_Options.txt" Then
                 FileIO.FileSystem.DeleteFile(path1)     '00801121 
             End If

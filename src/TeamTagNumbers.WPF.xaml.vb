@@ -569,7 +569,7 @@ And BYTE2 = "" Then Exit Sub
             MnuDontCount.IsChecked = True
             DesiredCount = 0                 'need a direct trigger of dept by variable DesiredCout
 
-            FS = Dir("AutoTag_Options.txt")
+            FS = Dir(PuncherOpTxt)
             ' Once the options file is deleted, no tags-per-team choice is stored.
             If FS = "AutoTag_Options.txt" Then FileIO.FileSystem.DeleteFile(PuncherOpTxt)
             If Not LiveRegistration Then MnuTagsDirect_Click() 'Even if Tag per Team not selected in AUTOTAG OP - NEED DIRECT ENTRY VARIABLE TO CALL TAGTEAMCOUNT

@@ -235,7 +235,7 @@ Partial Public Class TeamTagNumbers
         Dim TempLine As String = ""
         AutoFile1 = ""
         AutoFile2 = ""
-        Dim TempFile As String = Dir("AutoTag_Options.txt")
+        Dim TempFile As String = Dir(PARENTPATH & "\AutoTag_Options.txt")
         ' The options are only read when Dir returns exactly this name.
         If TempFile = "AutoTag_Options.txt" Then
             Dim TagFilNum1 As Integer = FreeFile()
