@@ -298,7 +298,8 @@ ZZ142:          If Right$(CURRENT_LINE, 1) = vbTab Then
                         'SUPPRESSES PRINTING BEYOND THE PAGERANGE.
                         Exit For
                     End If
-                    Printing.NEXTPAGE()
+                    ' The pages before StartPage are dropped from the queue instead of printed.
+                    If CurrentPage < StartPage Then ReDim DEBUGPRINTLINES(0), Printing.PRINTBUFFER(0) Else Printing.NEXTPAGE()
                     CurrentPage = CurrentPage + 1
                     'PRINT TAGGFILE HEADING LINES.
                     If LongList = True Then
@@ -395,6 +396,7 @@ ZZ150:      StripToTab()  'Name
 
 
 C1195:  Next I
+        If CurrentPage < StartPage Then ReDim DEBUGPRINTLINES(0), Printing.PRINTBUFFER(0)
         Printing.ENDPRINT()
         SPEAK("DING")
         DoDummyPrint()
