@@ -6,7 +6,7 @@ Imports System.Windows.Threading
 Partial Public Class EventSetup
     Inherits System.Windows.Window
 
-    Private Sub DTpicker2_Clicked() Handles DTPicker2text.MouseUp
+    Private Sub DTpicker2_Clicked() Handles DTPicker2text.PreviewMouseUp
         Dim CheckText As String
 
         If ERRORTRAP Then On Error Resume Next
