@@ -67,7 +67,7 @@ Partial Public Class EventSetup
                 End Try
             End If
 
-            If f.Name = "WPFDaylight" Then
+            If f.Name = "WPFDaylight" And Not KeepDaylight Then
                 Try
                     f.Close()
                 Catch ex As Exception

@@ -19,6 +19,7 @@ Partial Public Class EventSetup
 	Dim MessageFore As System.Windows.Media.Brush 'letters  color
 	Dim DTpickerRefTime As Boolean
 	Dim TagOptionsChanged As Boolean
+	Dim KeepDaylight As Boolean 'set once CheckDaylight opens the Daylight window, so EXIT's closing leaves it open
 	Dim DeletingCourse As Boolean
 	Dim RefTimeChanged As Boolean
 	Dim ClickCOURSEHot As Boolean
@@ -376,6 +377,7 @@ Do you want to continue with this Time Limit setup?
 			If Reply = MsgBoxResult.Yes Then
 				' Open helper forms are closed before the Daylight window is shown.
 				CloseMyOpenForms()
+				KeepDaylight = True
 				Dim DaylightWindow As Daylight = New Daylight
 				DaylightWindow.Show()
 			ElseIf Reply <> MsgBoxResult.No Then
