@@ -83,7 +83,7 @@ Partial Public Class TeamTagNumbers
             Err.Clear()
         End If
 
-        READLINE = Dir("AutoTag_Options.txt")
+        READLINE = Dir(PARENTPATH & "\AutoTag_Options.txt")
         If READLINE <> "AutoTag_Options.txt" Then
         Else
             'READ THE FILE:
@@ -298,7 +298,8 @@ ZZ142:          If Right$(CURRENT_LINE, 1) = vbTab Then
                         'SUPPRESSES PRINTING BEYOND THE PAGERANGE.
                         Exit For
                     End If
-                    Printing.NEXTPAGE()
+                    ' The pages before StartPage are dropped from the queue instead of printed.
+                    If CurrentPage < StartPage Then ReDim DEBUGPRINTLINES(0), Printing.PRINTBUFFER(0) Else Printing.NEXTPAGE()
                     CurrentPage = CurrentPage + 1
                     'PRINT TAGGFILE HEADING LINES.
                     If LongList = True Then
@@ -395,6 +396,7 @@ ZZ150:      StripToTab()  'Name
 
 
 C1195:  Next I
+        If CurrentPage < StartPage Then ReDim DEBUGPRINTLINES(0), Printing.PRINTBUFFER(0)
         Printing.ENDPRINT()
         SPEAK("DING")
         DoDummyPrint()
@@ -769,7 +771,7 @@ C1195:  Next I
             ' Removing AutoTag_Options.txt means PrintList no longer finds the "TWO" option after
             ' live allocation stops.
             path1 = PARENTPATH & "\AutoTag_Options.txt"
-            fd = Dir("AutoTag_Options.txt")     '00801150 
+            fd = Dir(path1)     '00801150 
             If fd = "AutoTag_Options.txt" Then
                 FileIO.FileSystem.DeleteFile(path1)     '00801121 
             End If
