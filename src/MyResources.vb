@@ -1,5 +1,5 @@
 ' My.Resources for the sounds that SPEAK plays and the sample texts PrinterChoices prints.
-' The files in Resources\ are blank placeholders (short silent sounds, empty samples).
+' The sounds in Resources\ are short silent placeholders; the print samples are short plain samples of each printout.
 Namespace My.Resources
 
     Friend Module Resources
