@@ -68,6 +68,7 @@ Class Network
             ' "Me" means the event files are on this computer, which matches the rule Save uses.
             Text2.Text = "Me"
             If My.Computer.FileSystem.FileExists(PARENTPATH & "\Network_Options.txt") Then
+                READFILENUMBER = FreeFile()
                 FileOpen(READFILENUMBER, PARENTPATH & "\Network_Options.txt", OpenMode.Input)
                 Do Until EOF(READFILENUMBER)
                     Dim A As String = LineInput(READFILENUMBER)
@@ -132,6 +133,7 @@ Class Network
             NETWORKPATHS(UBound(NETWORKPATHS)) = "Event SOURCE = " & BYTE0
         End If
         ' Output mode replaces the whole file.
+        WRITEFILENUMBER = FreeFile()
         FileOpen(WRITEFILENUMBER, PARENTPATH & "\Network_Options.txt", OpenMode.Output)
         For J = 1 To UBound(NETWORKPATHS)
             Print(WRITEFILENUMBER, (NETWORKPATHS(J) & vbNewLine))

@@ -57,8 +57,8 @@ Public Class Search
         TitleHeight = 41
         Dim DeltaHeight As Double = 5
         Height += DeltaHeight
-        ' With the XAML size, Height becomes 80 + 5 = 85, so MyRatio = (85 - 41) / 650, about
-        ' 0.0677.
+        ' With the XAML size, Height becomes 310 + 5 = 315, so MyRatio = (315 - 41) / 650, about
+        ' 0.4215.
         MyRatio = (Height - TitleHeight) / Width
 
         Option1.ToolTip = "Search for a NAME." & vbNewLine & "The name can be a person or a team name."
