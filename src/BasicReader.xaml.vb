@@ -28,8 +28,8 @@ Public Class BasicReader
     Private X As Single, Y As Single
     Public PageNum As Integer
     Public FalseTag As String
-    Private Read1 As Boolean, Read2 As Boolean, Read3 As Boolean, Read4 As Boolean, Read5 As Boolean, Read6 As Boolean, Read7 As Boolean, Read8 As Boolean
-    Private Read9 As Boolean, Read10 As Boolean, Read11 As Boolean, Read12 As Boolean, Read13 As Boolean, Read14 As Boolean, Read15 As Boolean
+    Private Read1 As Visibility, Read2 As Visibility, Read3 As Visibility, Read4 As Visibility, Read5 As Visibility, Read6 As Visibility, Read7 As Visibility, Read8 As Visibility
+    Private Read9 As Visibility, Read10 As Visibility, Read11 As Visibility, Read12 As Visibility, Read13 As Visibility, Read14 As Visibility, Read15 As Boolean
     Private Courses() As String
     Private LocalBytes() As String
     Private CourseOvertime() As String
@@ -318,6 +318,9 @@ Public Class BasicReader
         DISPLAYOBJECT.Left = My.Computer.Screen.WorkingArea.Width - DISPLAYOBJECT.Width - 100
 
         READ_TAGS.Hide()
+        ' Saved once READ_TAGS is set up, so BACK to start restores it even before BACK TO START
+        ' (Label12) has saved it.
+        SaveAllCONTROLS()
         NumberOfCourses = 0 ' counting all courses into the array.
         Dim TOPSEEN As Integer
         TOPSEEN = UBound(CourseCollection)
@@ -399,8 +402,8 @@ Public Class BasicReader
         Command9_Click()
     End Sub
     ''' <summary>
-    ''' Reverses Label12_Click: restores the READ_TAGS controls saved there and returns to tag
-    ''' reading.
+    ''' Reverses Label12_Click: restores the READ_TAGS controls saved there (or at load) and
+    ''' returns to tag reading.
     ''' </summary>
     Private Sub Command9_Click()
         If ERRORTRAP Then On Error Resume Next
