@@ -313,7 +313,7 @@ EndLoop:
         If TotalTeams > UBound(TAGGFILE) - 4 Then
             MESSAGEACTIVE = True
             Reply = MsgBox("Stuffed eh? More teams than tags.")
-            SpareTagCount2 = UBound(TAGGFILE) - 4
+            SpareTagCount2 = 0
             Retry = "NO"
             GoTo EndTest
         End If
@@ -358,7 +358,7 @@ EndLoop:
             End If
         End If
 EndTest:
-        Tester = "You are " & TotalTeams - UBound(TAGGFILE) + 5 & " Tags short to have one Tag per team." & vbNewLine
+        Tester = "You are " & TotalTeams - UBound(TAGGFILE) + 4 & " Tags short to have one Tag per team." & vbNewLine
         SpareTagCount = SpareTagCount2
         ExtraMax = 0
         If NumberStill > 0 And SpareTagCount > 0 Then
@@ -376,7 +376,7 @@ EndTest:
 
         If Option3.IsChecked = True And MaxPerTeam < 5 Then
             Retry = "NO"
-            Tester = "You are " & TotalPeople - (UBound(TAGGFILE) - 2) &
+            Tester = "You are " & TotalPeople - (UBound(TAGGFILE) - 4) &
                 " Tags short to have one Tag per person." & vbNewLine
         End If
 
@@ -584,8 +584,10 @@ NewNumsDone:
                             Heldover += 1
                         End If
                     Else
-                        MatchingTwo -= 1
-                        MatchingMore += 1
+                        If OptionC = 3 Then
+                            MatchingTwo -= 1
+                            MatchingMore += 1
+                        End If
 
                         If BYTE0 <> "" Then
                             OnlyOne += 1
@@ -758,7 +760,7 @@ ElseIf002:
             I = 1 : Position = 1
 
             Do
-                If I > UBound(TAGGFILE) - 2 Then Exit Do
+                If I > UBound(TAGGFILE) - 4 Then Exit Do
                 If Position > Val(Text1.Text) Then Exit Do
                 ' Str puts a leading space before positive numbers, which is cut off: Str(12) is "
                 ' 12", giving "12". The first 6 characters of the row are kept.
@@ -768,7 +770,7 @@ ElseIf002:
                 I = I + 1
                 ' With two tags per team, the next row gets the same number without category or
                 ' course.
-                If Option2.IsChecked = True Then
+                If Option2.IsChecked = True And I <= UBound(TAGGFILE) - 4 Then
                     TAGGFILE(I + 3) = Strings.Left(TAGGFILE(I + 3), 6) & Right(Str(Position), Len(Str(Position)) - 1)
                     I = I + 1
                 End If
@@ -852,7 +854,7 @@ ElseIf002:
                 CommaPos = InStr(1, NEWCATS(I), Label6.Content.ToString & ",")
                 If CommaPos = 0 Then
                     If Right(NEWCATS(I), Len(Label6.Content)) =
-                                Label6.Content.ToString Then NEWCATS(I) = CrookWord
+                                Label6.Content.ToString Then NEWCATS(I) = Strings.Left(NEWCATS(I), Len(NEWCATS(I)) - Len(Label6.Content.ToString)) & CrookWord
                     GoTo ElseIf005
                 End If
 
@@ -1683,7 +1685,7 @@ SetDefaults:
 
     ''' <summary>
     ''' A tab is added to each row so the last field is also tab-bounded and only whole fields
-    ''' match. It is removed again from rows that contained the word.
+    ''' match. It is removed again from every row afterwards.
     ''' </summary>
     Private Sub ReplaceText()
         If ERRORTRAP Then On Error Resume Next
@@ -1706,8 +1708,8 @@ SetDefaults:
                     StripToTab()
                     If BYTE0 = Label6.Content.ToString Then _
                         FileList1(I) = BYTE2 & List1.SelectedItem.ToString & vbTab & CURRENT_LINE
-                    FileList1(I) = Strings.Left(FileList1(I), Len(FileList1(I)) - 1)
                 End If
+                FileList1(I) = Strings.Left(FileList1(I), Len(FileList1(I)) - 1)
             Next
         End If
         SUBMESSAGE = "AutoTagNums.ReplaceText"
@@ -1818,8 +1820,8 @@ SetDefaults:
                                     NEWNUMS(I) = "" : TaggData(J - 2) = "" : ALLOCATED(J + 1) = "A"
                                     Exit For
                                 Else
-                                    TAGGFILE(J) = TaggData(J - 3) & vbTab & NEWNUMS(I) & vbTab & NEWCATS(I) &
-                                         vbTab & NEWCOURSES(I) & vbTab & COMMANAMES(I) & vbTab & COMMANAMES(I) & vbTab & NEWTEAMS(I) & vbTab & NEWCAPS(I)
+                                    TAGGFILE(J) = Strings.Left(TAGGFILE(J), 5) & vbTab & NEWNUMS(I) & vbTab & NEWCATS(I) &
+                                         vbTab & NEWCOURSES(I) & vbTab & COMMANAMES(I) & vbTab & NEWTEAMS(I) & vbTab & NEWCAPS(I)
 
                                 End If
                             Else
@@ -1870,8 +1872,8 @@ SetDefaults:
             End If
         Next
 
-        TagsShort = UBound(NEWNUMS)
-        If Option2.IsChecked = True Then TagsShort = TagsShort + TagsShort
+        TagsShort = UBound(NEWNUMS) - UBound(TaggData)
+        If Option2.IsChecked = True Then TagsShort = TagsShort + UBound(NEWNUMS)
         If Option3.IsChecked = True Then TagsShort = TotalPeople - UBound(TaggData)
         If PreviousteamRank > 0 Then
             MESSAGEACTIVE = True
