@@ -152,6 +152,7 @@ Public Class BasicReader
     End Sub
 
     Private Sub Close_Form() Handles Me.Closed
+        If Timer1 IsNot Nothing Then Timer1.Stop()
         Form_Unload()
     End Sub
 
@@ -307,6 +308,7 @@ Public Class BasicReader
         If Not RESULT_S.MnuNAMES.IsChecked Then RESULT_S.MnuNAMES_Click()
         If Not RESULT_S.MnuFinishTime.IsChecked Then RESULT_S.MnuFinishTime_Click()
         RESULT_S.Hide()
+        Q = False
         For Each MYWINDOW As Window In Application.Current.Windows
             If MYWINDOW.Name = ("WPFRogaineID") Then Q = True
         Next
@@ -534,6 +536,7 @@ Public Class BasicReader
                 If My.Computer.FileSystem.FileExists(STRING1) Then
                     READFILENUMBER = FreeFile()
                     FileOpen(READFILENUMBER, STRING1, OpenMode.Input)
+                    FILEOPENED = True
 
                 Else
                     MESSAGEACTIVE = True
@@ -541,7 +544,8 @@ Public Class BasicReader
                     Reply = MsgBox(ANSWER, MsgBoxStyle.Information, "ile NamesOptions.txt not found.")
                 End If
 
-            Else 'there is a NamesOptions.txt file
+            End If
+            If FILEOPENED Then 'there is a NamesOptions.txt file
                 ITCONTROL = 0
                 Do While EOF(READFILENUMBER) = False
                     CurrentLine = (LineInput(READFILENUMBER))
@@ -1362,7 +1366,7 @@ Public Class BasicReader
                 "You cannot run the tutorial without this file." & vbNewLine & vbNewLine & _
                 "Contact your administrator, or download the file from the ARA Website or NZRA Website."
             MESSAGEACTIVE = True
-            MsgBox("EasyTeach.ach")
+            MsgBox(MSG)
         Else
             If MnuTutorial.Header.ToString = "START Tutorial" Then
                 MnuTutorial.Header = "STOP Tutorial"
@@ -1404,7 +1408,7 @@ Public Class BasicReader
 
                 MnuTutorial.Header = "START Tutorial"
                 READ_TAGS.Close()
-                EVENTNAME = "EasyBack"
+                If TutorialLoaded Then EVENTNAME = "EasyBack"
                 ' TutorialLoaded is True only after DoNextTutor has saved EasyBack and loaded
                 ' EasyTeach. Stopping earlier leaves nothing to reload.
                 If TutorialLoaded Then
@@ -2038,17 +2042,12 @@ Public Class BasicReader
         T1 = Now.Day
         T2 = Now.Month
         T3 = Now.Year
-        If NowMINUTES = 59 Then
-            NowMINUTES = 0
-            NowHOURS = NowHOURS + 1
-
-
-        End If
         ' Example: at 10:14:40 with AddMins 3, NowTime is for 10:15:00 and PlusTime for 10:18:00.
         ' Seconds are always "00".
-        NowMINUTES = NowMINUTES + 1
-        ' The date text is built day/month/year and read back by CDate under the current culture.
+        ' The date text is built day/month/year and read back by CDate under the current culture;
+        ' one minute is then added, so minute 59 carries into the next hour and day.
         SUPERTIME = T1 & "/" & T2 & "/" & T3 & " " & NowHOURS & ":" & NowMINUTES & ":" & "00"
+        SUPERTIME = DateAdd(DateInterval.Minute, 1, SUPERTIME)
         NowTime = NZtoAussie(SUPERTIME)
         TimeNow = CDate(SUPERTIME)
         ADDTHEMINS = DateAdd(DateInterval.Minute, AddMins, TimeNow)
