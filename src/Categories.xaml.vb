@@ -94,8 +94,9 @@ Public Class Categories
     End Sub
 
     Private Sub Command2_Click() Handles Command2.Click  'Exit button
+        Dim ArchiveScreen As Boolean = (Frame2.Visibility = Visibility.Visible)
         ExitCheck()          'Check to make sure saving changes is desired
-        If RogaineID.QuitButton Then Me.Close()
+        If RogaineID.QuitButton And Not ArchiveScreen Then Me.Close()
     End Sub
 
     Private Sub ExitCheck()
@@ -564,7 +565,7 @@ End Sub
             If Index + ScrollValue >= UBound(CatLines) Then        'At the bottom row
                 ScrollValue = UBound(CatLines) - Index
                 If Text1(Index).Text <> "" Then
-                    ReDim Preserve CatLines(UBound(CatLines) + 1) : CatLines(UBound(CatLines) - 1) = BYTE9 & vbTab & OldText1BackColor
+                    ReDim Preserve CatLines(UBound(CatLines) + 1) : CatLines(UBound(CatLines)) = BYTE9 & vbTab & OldText1BackColor
                 Else
                     Exit Sub
                 End If
@@ -892,7 +893,7 @@ End Sub
             FileClose(myFile) : FILEOPENED = False
         Else    'LOAD DEFAULTS
             ' This default list is used when the file is missing: 14 lines, the last one blank.
-            ReDim CatLines(15)
+            ReDim CatLines(14)
             CatLines(1) = "(none)" & vbTab & OldText1BackColor
             CatLines(2) = "M" & vbTab & OldText1BackColor
             CatLines(3) = "MV,M" & vbTab & OldText1BackColor
@@ -1025,6 +1026,7 @@ End Sub
                 Loop While CURRENT_LINE <> ""
                 SecondText = Replace
             End If
+            CatLines(i) = FirstText & SecondText & vbTab & ColorText
         Next i
         CatIndex = myIndex
         SUBMESSAGE = "Categories.CheckTextBoxes"
@@ -1123,10 +1125,10 @@ End Sub
                 'now find if the name matches a name in the CategoryList()
                 For i = 1 To UBound(CatLines)
                     ' A code is kept only when it exactly equals (case-sensitive) an existing name
-                    ' whose line number differs from Index. Anything else typed is dropped, so the
+                    ' on a line other than this row's. Anything else typed is dropped, so the
                     ' box ends up holding only known names, each with a leading comma.
                     If BYTE0 = CatArray(i) Then
-                        If i <> Index Then NewCodes = NewCodes & "," & BYTE0
+                        If i <> myCatIndex Then NewCodes = NewCodes & "," & BYTE0
                     End If
                 Next i
             End If
@@ -1168,9 +1170,8 @@ End Sub
 
         'Compile list of changes and additions
         Dim cArr() As String
-        ' Both outer loops stop one short of UBound. The last entry of each array is never checked
-        ' as a source, though it can still be found as a match.
-        For i = 1 To UBound(CatLines) - 1
+        ' Both outer loops run to UBound, so every entry of each array is checked as a source.
+        For i = 1 To UBound(CatLines)
             CURRENT_LINE = CatLines(i)
             GetTabDelimitedText()
             BYTE2 = BYTE0 : CURRENT_LINE = BYTE0
@@ -1202,7 +1203,7 @@ End Sub
             End If
         Next i
 
-        For i = 1 To UBound(CatLinesOld) - 1
+        For i = 1 To UBound(CatLinesOld)
             CURRENT_LINE = CatLinesOld(i)
             GetTabDelimitedText()
             BYTE4 = BYTE0 : CURRENT_LINE = BYTE0
@@ -1404,20 +1405,20 @@ End Sub
             End While
             FileClose(myLine)
             If UBound(ArchList) > 2 Then
-                ReDim CatLines(0), CatLinesOld(0)
+                ReDim CatLines(1), CatLinesOld(1)
                 'ARCHLIST 0 - has the event name
                 CURRENT_LINE = ArchList(1)
                 If InStr(1, CURRENT_LINE, "(none)", CompareMethod.Text) = 0 Then
-                    CatLines(0) = "(none)" & vbTab & OldText1BackColor
-                    CatLinesOld(0) = "(none)" & vbTab & OldText1BackColor
+                    CatLines(1) = "(none)" & vbTab & OldText1BackColor
+                    CatLinesOld(1) = "(none)" & vbTab & OldText1BackColor
                     ReDim Preserve CatLines(2), CatLinesOld(2)
+                    CatLines(2) = CURRENT_LINE & vbTab & OldText1BackColor
+                    CatLinesOld(2) = CURRENT_LINE & vbTab & OldText1BackColor
+                Else
                     CatLines(1) = CURRENT_LINE & vbTab & OldText1BackColor
                     CatLinesOld(1) = CURRENT_LINE & vbTab & OldText1BackColor
-                Else
-                    CatLines(0) = CURRENT_LINE & vbTab & OldText1BackColor
-                    CatLinesOld(0) = CURRENT_LINE & vbTab & OldText1BackColor
                 End If
-                For i = 1 To UBound(ArchList)
+                For i = 2 To UBound(ArchList)
                     CURRENT_LINE = ArchList(i)
                     ReDim Preserve CatLines(UBound(CatLines) + 1)
                     CatLines(UBound(CatLines)) = CURRENT_LINE & vbTab & OldText1BackColor
