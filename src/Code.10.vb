@@ -44,6 +44,10 @@ Sub StringToDate()
             CURRENT_LINE = Microsoft.VisualBasic.Right(CURRENT_LINE, Len(CURRENT_LINE) - I - 0)
 
             I = InStr(CURRENT_LINE, ":")
+            If I = 0 Then
+                I = InStr(CURRENT_LINE & " ", " ")
+                CURRENT_LINE = Microsoft.VisualBasic.Left(CURRENT_LINE, I - 1) & ":0" & Microsoft.VisualBasic.Mid(CURRENT_LINE, I)
+            End If
             MINUTE1 = Val(Microsoft.VisualBasic.Left(CURRENT_LINE, I - 1))
             CURRENT_LINE = Microsoft.VisualBasic.Right(CURRENT_LINE, Len(CURRENT_LINE) - I - 0)
 
@@ -59,6 +63,7 @@ Sub StringToDate()
                 ' Only the first letter after the seconds is checked, so "P" or "p" counts as
                 ' afternoon.
                 If UCase(Microsoft.VisualBasic.Left(CURRENT_LINE, 1)) = "P" Then PM = True
+                If UCase(Microsoft.VisualBasic.Left(CURRENT_LINE, 1)) = "A" And HOUR1 = 12 Then HOUR1 = 0
             End If
         End If
     End If
