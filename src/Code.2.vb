@@ -44,6 +44,8 @@ Partial Module Code
 
             localFile = Microsoft.VisualBasic.Right(TAGDATA(I), Len(TAGDATA(I)) - 3)    ' remove the "@@\t"
             I += 1      ' set I to 1st punchline
+            If I > UBound(TAGDATA) Then Continue For
+            If Left(TAGDATA(I), 2) = "@@" Then I -= 1 : Continue For      ' tag file with no lines
             ' Each tag file starts from the global reference. A ReferenceTime= on its first line
             ' overrides it, so one file's reference never carries into the next.
             TAGREFERENCETIME = PUNCHREFERENCETIME
@@ -465,7 +467,7 @@ L1:
             If tempDateonly1 > tempDateonly And DAYSAVEDONE = False And CHANGEDATE = "" Then DAYSAVINGWARNING = True
 
         End If
-        If IsDate(LASTFINISHDATE) Then FINALFINISHTIME = LASTFINISHDATE.ToString()
+        If LASTFINISHDATE <> Date.MinValue Then FINALFINISHTIME = LASTFINISHDATE.ToString()
         CURRENT_LINE = REFERENCE
         SUBMESSAGE = "Code.DAYLIGHTDATA"
         If Err.Number Then ADDtoLOG()
