@@ -144,6 +144,7 @@ Partial Module Code
                         End If
                     End If
                     If PATHFOUND = False Then
+                        PATERROR = True
                         MESSAGE3 = MESSAGE3 & "The Folder " & BYTE0 & " exists but cannot be written to." & vbCrLf &
                                    "You must allow writes to this folder And its sub-folders." & vbCrLf
                         GoTo NEXTPATH
@@ -178,7 +179,7 @@ NEXTPATH:
             End If
         Loop
 
-        ' Only a missing folder sets PATERROR. When every folder is missing, no splash is shown.
+        ' A missing or unwritable folder sets PATERROR. When every folder is missing, no splash is shown.
         If PATERROR = False Then
             SPLASH((1000), "Ding", "Paths Validated.")
         Else
