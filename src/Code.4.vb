@@ -281,9 +281,9 @@ Partial Module Code
 
         If READFILEMESSAGE = "" Then READFILEMESSAGE = "Can't find file " + name
         Dim Filename1 As String = name
-        ' Filename1 keeps only the text after the first backslash, because Dir returns a bare file
+        ' Filename1 keeps only the text after the last backslash, because Dir returns a bare file
         ' name. The compare below ignores case.
-        For K As Integer = 1 To Len(name)
+        For K As Integer = Len(name) To 1 Step -1
             If Left(Right(name, Len(name) - K + 1), 1) = "\" Then
                 Filename1 = Right(name, Len(name) - K)
                 Exit For
