@@ -312,6 +312,8 @@ ReadTagNumIntoRam_Exit:
             If Left(CURRENT_LINE, 1) = Chr(9) Then
                 CURRENT_LINE = Right(CURRENT_LINE, Len(CURRENT_LINE) - 1)
                 REBUILD_LINE = REBUILD_LINE & Chr(9)
+            ElseIf Left(CURRENT_LINE, 1) = " " Then
+                CURRENT_LINE = Right(CURRENT_LINE, Len(CURRENT_LINE) - 1)
             Else
                 Call GetTabDelimitedText()
                 REBUILD_LINE = REBUILD_LINE + Trim(BYTE0)
