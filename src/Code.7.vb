@@ -324,6 +324,7 @@ Partial Module Code
 
                 ' A positive DURATIONVARIANCE means ONESTRING is later than the current selection.
                 ' FINALSTRING then follows it, and the tie-breaks below use the same sign.
+                DURATIONVARIANCE = 0
                 If IsDate(EARLIESTFINISHTIME) And IsDate(ONESTRING) Then
                     DURATIONVARIANCE = DateDiff("s", EARLIESTFINISHTIME, ONESTRING)
                     If DURATIONVARIANCE > 0 Then FINALSTRING = ONESTRING
@@ -537,11 +538,11 @@ Partial Module Code
             TAGLIST = Left(TAGLIST, Len(TAGLIST) - 1)
             If IGNORETAG Then
                 Do Until TEMP = ""
-                    ' TEMP is consumed in fixed steps of four characters plus a comma, so the
-                    ' IGNORE marking relies on four-character tags. For example, "AB12,CD34,"
-                    ' marks AB12* and CD34*.
-                    ZM = Left(TEMP, 4)
-                    TEMP = Right(TEMP, Len(TEMP) - 5)
+                    ' TEMP is consumed one tag at a time, up to and including each comma.
+                    ' For example, "AB12,CD34," marks AB12* and CD34*.
+                    Z = InStr(1, TEMP, ",")
+                    ZM = Left(TEMP, Z - 1)
+                    TEMP = Right(TEMP, Len(TEMP) - Z)
                     TAGLIST = Replace(TAGLIST, ZM, ZM & "*")
                 Loop
             End If
