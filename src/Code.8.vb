@@ -369,7 +369,10 @@ Partial Module Code
         BYTE0 = ""
         C1 = 1
         Do
-            If Len(TBE) = 0 Then Exit Do
+            If Len(TBE) = 0 Then
+                BYTE0 = ""
+                Exit Do
+            End If
             L1 = InStr(1, TBE, vbTab)      '       find each TAB position
             If L1 = 0 Then
                 BYTE0 = TBE
@@ -456,9 +459,9 @@ Partial Module Code
                 ' to eleven passes, ignoring case.
                 Do
                     If REGISTERNAME = "" Then Exit Do
-                    L1 = InStr(1, ONENAME, KX, vbTextCompare)
+                    L1 = InStr(1, ONENAME & ",", KX & ",", vbTextCompare)
                     If L1 = 1 Then
-                        ONENAME = Trim(Replace(ONENAME, KX, "", 1, -1, vbTextCompare))
+                        ONENAME = Trim(Mid(ONENAME, Len(KX) + 2))
                         K2 = K2 + 1
                     Else
                         Exit Do
@@ -468,8 +471,8 @@ Partial Module Code
                 BYTE0 = REGISTERNAME
 
             Else
-                ' A later name already in BYTE0 followed by a comma is skipped, ignoring case.
-                If InStr(1, BYTE0, REGISTERNAME & ",", vbTextCompare) = 0 Then BYTE0 = BYTE0 & ", " & REGISTERNAME
+                ' A later name already in BYTE0 is skipped, ignoring case.
+                If InStr(1, ", " & BYTE0 & ",", ", " & REGISTERNAME & ",", vbTextCompare) = 0 Then BYTE0 = BYTE0 & ", " & REGISTERNAME
             End If
 
             CURRENT_LINE = ONENAME
