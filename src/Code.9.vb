@@ -353,7 +353,7 @@ Partial Module Code
                         If LOWERLIM > UPPERLIM Then Exit While
                     End While
 
-                    ONEXTTEST = SECONDSORT(FinalSortIndex(OINSERT))
+                    If OINSERT <= UBound(FinalSortIndex) Then ONEXTTEST = SECONDSORT(FinalSortIndex(OINSERT))
 
                     Exit While
                 End If
@@ -365,7 +365,7 @@ Partial Module Code
                     Else
                         OINSERT = LOWERLIM + 1
                     End If
-                    Exit While
+                    If ONEXTTEST <> FIRSTTES Then Exit While
                 End If
             End While
 
@@ -488,7 +488,7 @@ Partial Module Code
         End If
 
         BYTE0 = Left(CURRENT_LINE, POSIT - 1)
-        CURRENT_LINE = Right(CURRENT_LINE, Len(CURRENT_LINE) - POSIT - 1)
+        CURRENT_LINE = Mid(CURRENT_LINE, POSIT + 2)
 
         While Left(CURRENT_LINE, 1) = Chr(13) Or Left(CURRENT_LINE, 1) = Chr(10)
             CURRENT_LINE = Right(CURRENT_LINE, Len(CURRENT_LINE) - 1)
@@ -668,9 +668,8 @@ Partial Module Code
 
         File.Open(filename, FileMode.Open, FileAccess.Read, FileShare.None).Close()
         FileClose(1)
-        Exit Function
-
         If Err.Number <> 0 Then ADDtoLOG()
+        Exit Function
 
     End Function
 
