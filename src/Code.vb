@@ -705,9 +705,9 @@ Partial Module Code
         Next
 
         Dir(PARENTPATH & "\", vbDirectory)
-        ' Errors from both loops were cleared after being counted, so only an error still set at
-        ' this point brings up the warning and its description.
-        If Err.Number <> 0 Then
+        ' Errors from both loops were cleared after being counted, so a nonzero count or an error
+        ' still set at this point brings up the warning.
+        If Err.Number <> 0 Or ErrCounter > 0 Then
             ' Set just before MsgBox, which blocks until the user closes the box.
             MESSAGEACTIVE = True
             reply = MsgBox("Could not remove old event properly. You may have a file opened from one of the sub-folders." & Chr(13) & Chr(10) & Err.Description, MsgBoxStyle.Exclamation, "FILE SYSTEM ERROR")
