@@ -116,8 +116,10 @@ Public Class DatePick
                     'If the OneLetter is a floodgate as below, change WorkEFF
                     If WorkEFF = "Hours" Then
                         WorkEFF = "Minutes"
+                        If UCase(OneLetter) = "P" Then AMPM = "PM" : Exit Do
                     ElseIf WorkEFF = "Minutes" Then
                         WorkEFF = "AMPM"
+                        If UCase(OneLetter) = "P" Then AMPM = "PM" : Exit Do
                     ElseIf WorkEFF = "AMPM" Then
                         If IsCharLetter(OneLetter) = True Then
                             If UCase(OneLetter) = "P" Then
@@ -314,6 +316,7 @@ Datepick_UpMonthERROR:
             MyMonth = NewMonth
             MyYear = NewYear
         Catch ex As Exception
+            Timer1.Stop()
             MESSAGEACTIVE = True
             reply = MsgBox("You are choosing a date outside" &
             " the days in " & MonthName(NewMonth, False) & "." &
