@@ -430,7 +430,7 @@ LastPrintLine1:
 ' Continues from where the punch scan stopped. This loop ends only by running past the last line.
 ReadInteger:
         I = I + 1
-        If I > UBound(SwapList) Then Exit Sub
+        If I > UBound(SwapList) Then GoTo EndCompress
         CURRENT_LINE = SwapList(I)
         StripToTab()
         'Pick up the bonus as being separate and before any comments that involve punches.
@@ -458,12 +458,12 @@ ReadInteger:
             ShrinkList(UBound(ShrinkList)) = "Punches not scored by other Tags"
             'The next two lines are the punch list to follow.
             I = I + 1
-            If I > UBound(SwapList) Then Exit Sub
+            If I > UBound(SwapList) Then GoTo EndCompress
             CURRENT_LINE = SwapList(I)
             ReDim Preserve ShrinkList(UBound(ShrinkList) + 1)
             ShrinkList(UBound(ShrinkList)) = CURRENT_LINE
             I = I + 1
-            If I > UBound(SwapList) Then Exit Sub
+            If I > UBound(SwapList) Then GoTo EndCompress
             CURRENT_LINE = SwapList(I)
             ReDim Preserve ShrinkList(UBound(ShrinkList) + 1)
             ShrinkList(UBound(ShrinkList)) = CURRENT_LINE
@@ -474,7 +474,7 @@ ReadInteger:
             ReDim Preserve ShrinkList(UBound(ShrinkList) + 1)
             ShrinkList(UBound(ShrinkList)) = CURRENT_LINE
             I = I + 1
-            If I > UBound(SwapList) Then Exit Sub
+            If I > UBound(SwapList) Then GoTo EndCompress
             CURRENT_LINE = SwapList(I)
             ' A "No" or "Nil" line is kept as a blank entry so the lines after it stay at the same
             ' positions.
@@ -484,7 +484,7 @@ ReadInteger:
             ReDim Preserve ShrinkList(UBound(ShrinkList) + 1)
             ShrinkList(UBound(ShrinkList)) = CURRENT_LINE
             I = I + 1
-            If I > UBound(SwapList) Then Exit Sub
+            If I > UBound(SwapList) Then GoTo EndCompress
             CURRENT_LINE = SwapList(I)
             If InStr(1, CURRENT_LINE, "Nil", CompareMethod.Text) <> 0 Then
                 CURRENT_LINE = ""
@@ -492,7 +492,7 @@ ReadInteger:
             ReDim Preserve ShrinkList(UBound(ShrinkList) + 1)
             ShrinkList(UBound(ShrinkList)) = CURRENT_LINE
             I = I + 1
-            If I > UBound(SwapList) Then Exit Sub
+            If I > UBound(SwapList) Then GoTo EndCompress
             CURRENT_LINE = SwapList(I)
         End If
         Place = InStr(1, CURRENT_LINE, "FINAL SCORE", CompareMethod.Text)
