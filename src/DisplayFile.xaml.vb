@@ -5,7 +5,7 @@ Imports System.Windows.Controls
 
 Partial Public Class DisplayFile
     Private Shared Function ApplicationPath() As String
-        ' CodeBase is a URI, so the result keeps its file: prefix.
-        Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().GetName().CodeBase)
+        ' CodeBase is a URI, so it is converted to a local path first.
+        Return System.IO.Path.GetDirectoryName(New System.Uri(System.Reflection.Assembly.GetEntryAssembly().GetName().CodeBase).LocalPath)
     End Function
 End Class
