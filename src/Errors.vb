@@ -300,6 +300,7 @@ CHECKCPNUM:
                         If LINECOUNT = BYTE3 Then LINEtoDISPLAY = SBYTE4
                     End If
                 End If
+            ElseIf BYTE5 <> "" Then
                 If PINDEX <> 0 Then
                     LINEtoDISPLAY = LINEtoDISPLAY + ", Invalid Punch STATUS"
                 Else
@@ -1163,8 +1164,8 @@ TEAMSETUP:
                         ReDim Preserve T4TagsExtra(UBound(T4TagsExtra) + 1)
                         T4TagsExtra(UBound(T4TagsExtra)) = TEAMnum.ToString
                     ElseIf TEMPNUM = 5 Then
-                        ReDim Preserve T5Tags(UBound(T5Tags) + 1)
-                        T5Tags(UBound(T5Tags)) = TEAMnum.ToString
+                        ReDim Preserve T5TagsExtra(UBound(T5TagsExtra) + 1)
+                        T5TagsExtra(UBound(T5TagsExtra)) = TEAMnum.ToString
                     End If
                 Else
                     LINEtoDISPLAY = "Warning - Spare Tags in team " + TEAMnum.ToString + " on line " + TFLINE.ToString : ADD_DISPLAYLINES()
