@@ -78,7 +78,7 @@ Partial Public Class EventSetup
                     RefTimeLabel.Content = " " & PUNCHORIGINAL(1)
                     ' Index 4 of PUNCHORIGINAL holds the three check flags, so nothing is restored
                     ' when the array is shorter.
-                    If UBound(PUNCHORIGINAL) > 4 Then
+                    If UBound(PUNCHORIGINAL) >= 4 Then
                         CURRENT_LINE = PUNCHORIGINAL(4)
                         ' Characters 1, 2 and 3 of that line drive Check2, Check13 and Check4.
                         ' Only "1" checks a box, and Val of any other character gives 0. For
@@ -264,7 +264,9 @@ PastFinish:
         ' prompt to save. Otherwise only the stored changes are checked.
         If DTpickerRefTime = True And IsDate(RefTimeLabel.Content) = True Then
             Message = " Data changed."
+            Reply = vbOK
             IsRefTimeChanged()
+            If Reply = vbCancel Then Exit Sub
         Else
             CheckForStoreChanges()
         End If
@@ -345,6 +347,7 @@ PastFinish:
             ElseIf Reply = vbCancel Then
                 ' Cancel rebuilds the reference time screen as it was before the course click.
                 ClickREF_Click() ' back to refresh screen as before
+                Reply = vbCancel ' ClickREF_Click can ask again and replace Reply; ClickCOURSE_Click reads it.
 
                 Exit Sub
 
