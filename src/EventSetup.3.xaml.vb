@@ -360,7 +360,7 @@ Partial Public Class EventSetup
                     Do
                         Dim K As Integer = InStr(BYTE0, vbTab, CompareMethod.Text)
                         If K = 0 Then
-                            HoldTotal = TotalPath
+                            HoldTotal = BYTE0
                             TotalPath = ""
                             Exit For
                         End If
@@ -381,6 +381,7 @@ Partial Public Class EventSetup
                             If InStr(BYTE0, "\", CompareMethod.Text) = 0 Then Option5.IsChecked = True
                             ReadDisplay2Current()
                             ShowCourseInfo()
+                            Exit For
                         End If
                     Loop
 
@@ -400,16 +401,16 @@ Partial Public Class EventSetup
     Private Sub CleanList2Shadow()
         If ERRORTRAP Then On Error Resume Next
         CURRENT_LINE = ""
-        ' The remaining entries are joined with commas, the array is cut back to element 0, and
+        ' The remaining entries are joined with tabs, the array is cut back to element 0, and
         ' the text is split again with blank pieces skipped. This removes the cleared slot and
         ' keeps entries starting at index 1.
         For i = 1 To UBound(List2Shadow)
-            CURRENT_LINE = CURRENT_LINE & List2Shadow(i) & ","
+            CURRENT_LINE = CURRENT_LINE & List2Shadow(i) & vbTab
         Next
         ReDim List2Shadow(0)
         Do
             If CURRENT_LINE = "" Then Exit Do
-            StripToComma()
+            StripToTab()
             If BYTE0 = "" Then Continue Do
             ReDim Preserve List2Shadow(UBound(List2Shadow) + 1)
             List2Shadow(UBound(List2Shadow)) = BYTE0
@@ -480,8 +481,8 @@ Partial Public Class EventSetup
         Option5Left = True
     End Sub
     Private Sub Option5_Click()
-        ' The skip flag is used once and then reset, so only the click right after Option6_Click
-        ' is ignored.
+        ' The skip flag is used once and then reset, so a click made while it is set is ignored
+        ' once.
         If SkipOption5 Then SkipOption5 = False : Exit Sub
         Option6.IsChecked = False
         Option5.IsChecked = True
@@ -497,11 +498,12 @@ Partial Public Class EventSetup
         ' shows the earlier-courses caption. Otherwise the click just marks the course as changed.
         If Frame12_1.Content = "Tags from earlier courses -" Then
 
-            ' SkipOption5 makes the next Option5_Click return at once, so setting Option5 here
-            ' does not run its own change handling.
+            ' Setting Option5 here in code raises no Click, so SkipOption5 is cleared again
+            ' straight away and the next real click on Option5 is handled.
             SkipOption5 = True
             Option5.IsChecked = True
             Option6.IsChecked = False
+            SkipOption5 = False
             Dim K, L As Integer
             Dim GoodTotal As Boolean = False
             Dim TSName As String
