@@ -52,7 +52,7 @@ Partial Public Class EventSetup
         End If
         'Test to see if the Reference time has changed
         WRITE_LINE = RefTimeLabel.Content.ToString
-        If PUNCHORIGINAL(1) <> Right(WRITE_LINE, Len(WRITE_LINE) - 1) Then
+        If WRITE_LINE <> "" AndAlso PUNCHORIGINAL(1) <> Right(WRITE_LINE, Len(WRITE_LINE) - 1) Then
             TagOptionsChanged = True
             Message = " REFERENCE TIME changed."
             CURRENT_LINE = Message
@@ -64,10 +64,6 @@ Partial Public Class EventSetup
         If PUNCHORIGINAL(2) <> WRITE_LINE Then
             TagOptionsChanged = True
             Message = " CLOCK TOLERANCE changed."
-            CURRENT_LINE = Message
-            ADD_DISPLAYLINES()
-
-
             CURRENT_LINE = Message
             ADD_DISPLAYLINES()
         End If
