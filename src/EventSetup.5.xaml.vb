@@ -596,7 +596,7 @@ Partial Public Class EventSetup
     End Sub
 
     Private Sub DTPicker2Text_Key(sender As Object, e As Input.KeyEventArgs) Handles DTPicker2text.PreviewKeyDown
-        If e.Key = Key.Enter Then
+        If e.Key = Key.Enter AndAlso IsDate(DTPicker2text.Text) Then
             DTPicker2 = CDate(DTPicker2text.Text)
             DTPicker2_Change()
         End If
