@@ -200,9 +200,9 @@ Partial Public Class EventSetup
         ' The finish time is placed relative to the start, so nothing happens without a valid
         ' start date.
         If Not IsDate(Label16.Content) Then Exit Sub
-        ' Val returns 0 for non-numeric text, so empty, text or negative hours reset the whole
-        ' duration to 0:00 and discard the minutes.
-        If Val(TextHours.Text) <= 0 Then
+        ' Val returns 0 for non-numeric text, so empty or text hours count as zero. Negative hours
+        ' reset the whole duration to 0:00 and discard the minutes.
+        If Val(TextHours.Text) < 0 Then
             TextHours.Text = "0"
             TextMinutes.Text = "00"
         End If
@@ -226,7 +226,7 @@ Partial Public Class EventSetup
             DiffTimeMinsString = "00"
         End If
         DiffTimeHoursString = DiffTimeHours.ToString
-        DiffTimeHoursString = Right("00" & DiffTimeHoursString, 2)
+        DiffTimeHoursString = DiffTimeHoursString.PadLeft(2, "0"c)
         DiffTimeMinsString = Right("00" & DiffTimeMinsString, 2)
         If Check3.IsChecked = False Then Label6.Text = Trim(DiffTimeHoursString & ":" & DiffTimeMinsString & ":00")
 
