@@ -32,8 +32,10 @@ Partial Public Class EventSetup
         ' TRIM and set TIMEINTEXT (trimmed)
         TIMEINTEXT = Trim(Label6.Text)
 
-        ' TimeLimit still holds the value left by the previous call here, since it is only reset
-        ' from Check3 further down, so this duration recalculation follows the earlier state.
+        ' TimeLimit is taken from Check3 here, so this duration recalculation follows the current
+        ' state.
+        TimeLimit = "False"
+        If Check3.IsChecked Then TimeLimit = "True"
         If TimeLimit = "False" Then
             ' A 09:00 start and 15:00 finish give 21600 seconds.
             DURATION = DateDiff(DateInterval.Second, CDate(DESCRIPTIO), CDate(SHORTWARNI))
@@ -59,8 +61,6 @@ Partial Public Class EventSetup
         STARTWARN = ""
 
         If Option3.IsChecked = True Then STD_TAG = "Slowest Tag"
-        TimeLimit = "False"
-        If Check3.IsChecked Then TimeLimit = "True"
 
         If UCase(Strings.Left(Text4.Text, 5)) = "TOTAL" Or UCase(Strings.Left(Text4.Text, 5)) = "CHAIN" Then
 
