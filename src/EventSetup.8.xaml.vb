@@ -49,7 +49,9 @@ Partial Public Class EventSetup
 
 ContinueFromMessage:
 
-        If CURRENT_LINE = "" Then Exit Sub
+        If CURRENT_LINE = "" Then IgnoreHasCourseChanged = False : Exit Sub
+
+        Dim CourseLine As String = CURRENT_LINE
 
         ' SkipCheck5 is raised only around this programmatic change of Check5.
         SkipCheck5 = True
@@ -80,6 +82,7 @@ ContinueFromMessage:
         ' A start time that is not a valid date ends the display here, so the rest of the controls
         ' keep their previous values.
         If Not IsDate(BYTE0) Then
+            IgnoreHasCourseChanged = False
             Exit Sub
         End If
 
@@ -232,8 +235,8 @@ ContinueTAB:
 
             End If
 
-            ' This loop overwrites CURRENT_LINE. Afterwards it holds the last CourseInfo entry,
-            ' and that line is what the "=true" search below reads.
+            ' This loop overwrites CURRENT_LINE. Afterwards it holds the last CourseInfo entry.
+            ' The "=true" search below reads CourseLine, the line of the course shown.
             For k = 1 To UBound(CourseInfo)
 
                 CURRENT_LINE = CourseInfo(k)
@@ -298,11 +301,11 @@ ContinueTAB:
                 ' The search is case-insensitive. The folder is the text after "=true", minus one
                 ' leading tab and anything from the last tab on. For example,
                 ' "=true<tab>C:\Ev\A<tab>X" gives "C:\Ev\A".
-                j = InStr(CURRENT_LINE, "=true", CompareMethod.Text)
+                j = InStr(CourseLine, "=true", CompareMethod.Text)
 
                 If j Then
 
-                    BYTES6 = Right(CURRENT_LINE, Len(CURRENT_LINE) - j - 4)
+                    BYTES6 = Right(CourseLine, Len(CourseLine) - j - 4)
                     If Microsoft.VisualBasic.Left(BYTES6, 1) = Chr(9) Then BYTES6 = Right(BYTES6, Len(BYTES6) - 1)
 
                     TotalPath = BYTES6
