@@ -181,11 +181,11 @@ Do you want to continue with this Time Limit setup?
 		If ERRORTRAP Then On Error Resume Next
 
 		Message = ""
-		' The name check ignores case and starts at item 1. The selected item may match itself, so
+		' The name check ignores case and starts at item 0. The selected item may match itself, so
 		' re-saving the same course is allowed. A real duplicate resets the name to "New" and
 		' nothing is saved.
 		DuplicateCheck = UCase(Text4.Text)
-		For inum = 1 To List3.Items.Count - 1
+		For inum = 0 To List3.Items.Count - 1
 			ListCheck = UCase(List3.Items(inum).ToString)
 			If ListCheck = DuplicateCheck Then
 				If List3.SelectedIndex <> inum Then
@@ -353,6 +353,7 @@ Do you want to continue with this Time Limit setup?
 				' OK quits without saving, and leaves Reply as OK, so the daylight check is
 				' skipped.
 				If Reply <> MsgBoxResult.Ok Then
+					RogaineID.QuitButton = False
 					Exit Sub
 				End If
 			End If
