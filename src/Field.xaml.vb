@@ -168,13 +168,16 @@ Public Class Field
         For I = 0 To List1.Items.Count - 1
 
             ListLine = List1.Items(I).ToString
-            ' Each line must contain "__": the text before it is paired with every comma-separated
-            ' item after it. Example: "0009__ACB5,CCC5" queues "ACB5<tab>0009" and
-            ' "CCC5<tab>0009".
+            ' In a line with "__", the text before it is paired with every comma-separated item
+            ' after it; a line without "__" gets an empty team. Example: "0009__ACB5,CCC5" queues
+            ' "ACB5<tab>0009" and "CCC5<tab>0009".
             J = InStr(1, ListLine, "__", CompareMethod.Binary)
-            Team = Strings.Left(ListLine, J - 1)
-            ' Len - J - 1 drops the prefix and both underscores.
-            ListLine = Right(ListLine, Len(ListLine) - J - 1)
+            Team = ""
+            If J > 0 Then
+                Team = Strings.Left(ListLine, J - 1)
+                ' Len - J - 1 drops the prefix and both underscores.
+                ListLine = Right(ListLine, Len(ListLine) - J - 1)
+            End If
             Do
                 If Len(ListLine) = 0 Then Exit Do
                 Tag = ListLine
@@ -375,9 +378,10 @@ Public Class Field
         If X = "" Then Exit Sub
         Dim I As Integer
         I = InStr(1, X, "__", CompareMethod.Binary)
-        ' The text before "__" goes to SearchHuntFile in BYTE0; CURRENT_LINE comes back empty when
-        ' nothing matches.
-        BYTE0 = Strings.Left(X, I - 1)
+        ' The text before "__" (the whole line when there is none) goes to SearchHuntFile in
+        ' BYTE0; CURRENT_LINE comes back empty when nothing matches.
+        BYTE0 = X
+        If I > 0 Then BYTE0 = Strings.Left(X, I - 1)
 
         SearchHuntFile()
         If CURRENT_LINE <> "" Then
@@ -1002,7 +1006,7 @@ Public Class Field
             If Not .ShowDialog Then Exit Sub
 
             Path = .FileName
-            Title = .Title
+            Title = .SafeFileName
 
 
             If Err.Number <> 0 Then
@@ -1097,7 +1101,7 @@ Public Class Field
 
         Dim Title As String
 
-        Dim opnDlg = New Microsoft.Win32.OpenFileDialog
+        Dim opnDlg = New Microsoft.Win32.SaveFileDialog
         With opnDlg
             .InitialDirectory = Path
             .DefaultExt = ".txt"
