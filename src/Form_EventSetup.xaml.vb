@@ -408,8 +408,8 @@ Partial Public Class EventSetup
         LastI = UBound(CourseInfo)
         For I = 1 To LastI
             WRITE_LINE = CourseInfo(I)
-            ' Any line containing "New" followed by a tab, in any case, is left out of the file.
-            If InStr(1, WRITE_LINE, "New" & vbTab, vbTextCompare) = 0 Then
+            ' A line whose name field is "New", in any case, is left out of the file.
+            If StrComp(Split(WRITE_LINE & vbTab & vbTab, vbTab)(1), "New", CompareMethod.Text) <> 0 Then
                 Print(WRITENUMBER, WRITE_LINE & vbCrLf)
                 ReDim Preserve CourseInfoOld(UBound(CourseInfoOld) + 1)
                 CourseInfoOld(UBound(CourseInfoOld)) = WRITE_LINE
