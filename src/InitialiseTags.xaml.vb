@@ -163,7 +163,8 @@ Public Class InitialiseTags
                 ' Lines without ":\" are tag ranges; lines with it are paths to tag files.
                 If InStr(1, CURRENT_LINE, ":\") = 0 Then
                     ' TagPaths takes every range line, but TagGroups takes only a range that
-                    ' produced tags. TagConnected pairs the two arrays by index.
+                    ' produced tags; an unmatched TagPaths entry is dropped again at the end of
+                    ' the loop. TagConnected pairs the two arrays by index.
                     ReDim Preserve TagPaths(UBound(TagPaths) + 1)
                     TagPaths(UBound(TagPaths)) = CURRENT_LINE
                     STRG = ""
@@ -245,6 +246,7 @@ Public Class InitialiseTags
                         TagGroups(UBound(TagGroups)) = STRG
                     End If
 10:             End If
+                ReDim Preserve TagPaths(UBound(TagGroups))
             Loop
             FileClose(FILE)
         End If
@@ -785,7 +787,7 @@ ERRORHANDLER:
             GetDelimitedText()      'Look for the course number plus name.
             If Len(BYTE0) > 1 Then C = Microsoft.VisualBasic.Left(BYTE0, Len(BYTE0) - 1) ' Get Number solely.
             If C > UBound(ShortCourseNames) Then
-                C = 1
+                C = 0
             End If
         Else
             TEXTSTRING = C.ToString
