@@ -40,7 +40,7 @@ Public Class LinePick
       If ERRORTRAP = True Then On Error Resume Next
       List1.Items.Clear()
 
-      Dim I, POSITION, X1, X2, MIDDLE As Integer
+      Dim I, POSITION, X1, X2, MIDDLE, NUMBERED As Integer
       Dim TEMP5 As String
       Dim BYTES8 As String
       Dim TEMP3 As Long
@@ -64,13 +64,13 @@ Public Class LinePick
          POSITION = List1.Items.Count
 
          ' Lines with no leading number (Val gives 0) skip the search and go on the current end.
-         If POSITION = 0 Or TEMP3 = 0 Then
+         If TEMP3 = 0 Then
             List1.Items.Add(BYTES8)
             Continue For
          End If
 
          X1 = 0
-         X2 = List1.Items.Count
+         X2 = NUMBERED
          Do Until X1 >= X2
             ' "/" divides as floating point and Fix truncates, so X1 = 0 and X2 = 5 give MIDDLE =
             ' 2.
@@ -92,6 +92,7 @@ Public Class LinePick
          Else
             List1.Items.Insert(X1, BYTES8)
          End If
+         NUMBERED = NUMBERED + 1
 
       Next
 
