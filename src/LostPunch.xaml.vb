@@ -128,7 +128,7 @@ NextPtr:
             End If
             ' Lists are comma-terminated. A punch is added to the global and new-missing lists
             ' only once.
-            If InStr(1, MISSINGPUNCHLIST, NewPunch & ",", vbTextCompare) = 0 Then
+            If InStr(1, "," & MISSINGPUNCHLIST, "," & NewPunch & ",", vbTextCompare) = 0 Then
                 MISSINGPUNCHLIST = MISSINGPUNCHLIST & NewPunch & ","
                 NEWMISSINGPUNCH = NEWMISSINGPUNCH & NewPunch & ","
             End If
@@ -397,11 +397,11 @@ NextEntry:
                 GoTo NextEntry
             End If 'EOF(A) = False
 
-            FileClose(A)
         End If
+        FileClose(A)
 
         ' Both files receive the same lines. Index 0 is never written.
-        If PUNCH_ADDED = False Then
+        If PUNCH_ADDED = False And UBound(ReplacementFile) > 0 Then
             A = FreeFile()
             FileOpen(A, PARENTPATH & "\Course " & CURRENTCOURSE & "\" & ShortTeam & ".txt", OpenMode.Output)
             For F2 = 1 To UBound(ReplacementFile)
@@ -479,8 +479,8 @@ NextEntry:
 
                 GoTo NextEntry
             End If 'EOF
-            FileClose(F)
         End If   'EOF
+        FileClose(F)
 
         If LastLine = False Then
             'Here when an added punch was removed; rewrite both files.
