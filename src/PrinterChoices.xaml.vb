@@ -271,7 +271,7 @@ Public Class PrinterChoices
             Dim HoldPsel As String
             For Pnum = 0 To List2.Items.Count - 1
                 HoldPsel = List2.Items(Pnum).ToString
-                If InStr(PrinterGroup, HoldPsel & ",") = 0 Then PrinterGroup = PrinterGroup & HoldPsel & ","
+                If InStr("," & PrinterGroup, "," & HoldPsel & ",") = 0 Then PrinterGroup = PrinterGroup & HoldPsel & ","
             Next
             PrinterGroup = Strings.Left(PrinterGroup, Len(PrinterGroup) - 1)
         Else
@@ -350,7 +350,7 @@ Public Class PrinterChoices
         ' D: "A,D,B," without "D," is "A,B,", prefixed gives "D,A,B,", trimmed to "D,A,B".
         Dim PSel As String = SelectedPrinter & ","
         Dim Chosen As String = PrinterGroup & ","
-        Chosen = Replace(Chosen, PSel, "")
+        Chosen = Mid(Replace("," & Chosen, "," & PSel, ","), 2)
         Chosen = PSel & Chosen
         If Right$(Chosen, 1) = "," Then Chosen = Strings.Left(Chosen, Len(Chosen) - 1)
         PrinterGroup = Chosen
@@ -375,8 +375,8 @@ Public Class PrinterChoices
             MyOrientation = POrientation
             LocalFontSize = PFontSize
             MyDefaultFont = PDefaultFont
-            LinesPerPage = WPF_PLinesPerPage
             WPF_PLinesPerPage = "80"
+            LinesPerPage = WPF_PLinesPerPage
             ' Entry 1 has no portrait partner.
             With CurrentChoices(1)
                 .JobName = Combo3.Items(0).ToString
@@ -639,7 +639,7 @@ Public Class PrinterChoices
         If AddPrinters.Visibility = Windows.Visibility.Visible Then
             Dim PSel As String = Combo2.Text & ","
             Dim Chosen As String = PrinterGroup & ","
-            Chosen = Replace(Chosen, PSel, "")
+            Chosen = Mid(Replace("," & Chosen, "," & PSel, ","), 2)
             Chosen = PSel & Chosen
             If Right$(Chosen, 1) = "," Then Chosen = Strings.Left(Chosen, Len(Chosen) - 1)
             PrinterGroup = Chosen
@@ -693,7 +693,7 @@ Public Class PrinterChoices
         ' SizeChanged events before Form_Load finishes are ignored.
         If FormJustLoaded Then
             ' Height follows width so the canvas layout keeps its shape. Example: at width 810,
-            ' height = 470 / 540 * 810 + 30 = 735. Setting Height raises SizeChanged again, but it
+            ' height = 500 / 540 * 810 + 30 = 780. Setting Height raises SizeChanged again, but it
             ' gives the same value, so it settles.
             Me.Height = (MyRatio * Me.Width) + TitleHeight
         End If
@@ -702,13 +702,13 @@ Public Class PrinterChoices
         Dim ratio As Double
         TitleHeight = 30
 
-        ' The window starts 540 wide and 530 high. MyRatio is 470 / 540, about 0.87: at width 540,
-        ' Me_Sizechanged gives a height of 470 + 30 = 500.
+        ' The window starts 540 wide and 530 high. MyRatio is 500 / 540, about 0.93: at width 540,
+        ' Me_Sizechanged gives a height of 500 + 30 = 530.
         ratio = 540
         Dim NewHeight As Double = 500
         Me.Height = NewHeight + TitleHeight
         Me.Width = ratio
-        MyRatio = (NewHeight - TitleHeight) / ratio
+        MyRatio = NewHeight / ratio
 
         ' The log context is saved here and restored in Close_Form, so errors logged while this
         ' window is open carry its name.
@@ -911,7 +911,7 @@ Public Class PrinterChoices
             Reply = MsgBox("Changes made. Do you want To save them?", vbYesNoCancel, "YES saves, NO does Not, CANCEL stays in this Window.")
             ' Cancel keeps the window open with the edits intact.
             If Reply = vbCancel Then Exit Sub
-            If Reply = vbYes Then Call SaveSourceFiles()
+            If Reply = vbYes Then Call SAVEstuff()
             ' Marks the choice as made, so the Closed handler does not ask again.
             If Reply = vbNo Then SaveButtonCLicked = True
         End If
@@ -1207,6 +1207,7 @@ Public Class PrinterChoices
             End If
         Catch ex As Exception
             SUBMESSAGE = "ReadSourceFiles1"
+            If FILEOPENED Then FileClose(FNum)
             If Err.Number <> 0 Then Call ADDTOLOG()
         End Try
 
@@ -1256,6 +1257,7 @@ Public Class PrinterChoices
             FILEOPENED = False
             FileString = PARENTPATH & "\Reader_Settings.txt"
             If My.Computer.FileSystem.FileExists(FileString) Then
+                FNum = FreeFile()
                 FileOpen(FNum, FileString, OpenMode.Input)
                 FILEOPENED = True
             End If
@@ -1366,6 +1368,7 @@ Public Class PrinterChoices
 
         ' Entry 8 comes from the calling window's late-bound members. If any member is missing,
         ' the read throws and the Catch sets fixed defaults.
+        If ListSize >= 8 Then
         Try
             With SourceChoices(8)
                 .JobName = Combo3.Items(4).ToString
@@ -1384,6 +1387,7 @@ Public Class PrinterChoices
             SourceChoices(8).JobOrientation = "Portrait"
             SourceChoices(8).JobName = Replace(CallingForm.name.ToString, "WPF", "")
         End Try
+        End If
 
         ' Both copies start equal, so no change shows straight after a read.
         For Pnum = 1 To ListSize: CurrentChoices(Pnum) = SourceChoices(Pnum) : Next
@@ -1447,6 +1451,8 @@ Public Class PrinterChoices
         RealPrinter = MyDefaultPrinter
         If RogaineID.MyPrinter <> "" Then DefaultValue = RogaineID.MyPrinter
 
+        Combo2.Items.Clear()
+        List1.Items.Clear()
         For Each DisplayPrinter In System.Drawing.Printing.PrinterSettings.InstalledPrinters
             RealPrinter = DisplayPrinter
             Combo2.Items.Add(RealPrinter)
@@ -1605,8 +1611,8 @@ Public Class PrinterChoices
                     CURRENT_LINE = ReaderSettings(Srow)
                     If Srow = 4 Then
                         CURRENT_LINE = PrinterGroup & ","
-                        If InStr(CURRENT_LINE, SelectedPrinter & ",") Then
-                            CURRENT_LINE = Replace(CURRENT_LINE, SelectedPrinter & ",", "")
+                        If InStr("," & CURRENT_LINE, "," & SelectedPrinter & ",") Then
+                            CURRENT_LINE = Mid(Replace("," & CURRENT_LINE, "," & SelectedPrinter & ",", ","), 2)
                             PrinterGroup = SelectedPrinter & "," & CURRENT_LINE
                             If Right$(PrinterGroup, 1) = "," Then PrinterGroup = Strings.Left(PrinterGroup, Len(PrinterGroup) - 1)
                         Else
@@ -1746,6 +1752,7 @@ Public Class PrinterChoices
             If Pnum = 5 Then MarginHeader = "ALL RESULTS Portrait settings. "
             If Pnum = 6 Then MarginHeader = "WINNERS Portrait settings. "
             If Pnum = 7 Then MarginHeader = "Categories Portrait settings. "
+            If Pnum = 8 Then MarginHeader = CurrentChoices(8).JobName & " settings. "
 
             If CurrentChoices(Pnum).JobName <> SourceChoices(Pnum).JobName Then
                 ShowChanges = True
@@ -1754,9 +1761,9 @@ Public Class PrinterChoices
             If CurrentChoices(Pnum).JobOrientation <> SourceChoices(Pnum).JobOrientation Then
                 ShowChanges = True
                 Dim TleftLC = Replace(MarginHeader, "Landscape settings. ", "")
-                ' Job orientation is reported only for entries 1 to 4, because each portrait entry
+                ' Job orientation is reported only for entries 1 to 4 and 8, because each portrait entry
                 ' carries the same value as its landscape partner.
-                If Pnum = 1 Or Pnum = 2 Or Pnum = 3 Or Pnum = 4 Then
+                If Pnum = 1 Or Pnum = 2 Or Pnum = 3 Or Pnum = 4 Or Pnum = 8 Then
                     Differences = Differences & TleftLC & "JobOrientation changed from " & SourceChoices(Pnum).JobOrientation & " to " & CurrentChoices(Pnum).JobOrientation & vbCrLf
                 End If
             End If
@@ -1793,7 +1800,7 @@ Public Class PrinterChoices
 
         ' For the tag reading window, a selected printer not found in the group text also counts
         ' as a change.
-        If InStr(PrinterGroup, SelectedPrinter) = 0 And CallingForm.name.ToString = "WPFReadTags" Then
+        If InStr("," & PrinterGroup & ",", "," & SelectedPrinter & ",") = 0 And CallingForm.name.ToString = "WPFReadTags" Then
             ShowChanges = True : Differences = Differences & "PrinterGroup changed from " & PrinterGroup & " to " & SelectedPrinter & vbCrLf
         End If
 
