@@ -651,7 +651,13 @@ Class PunchValues
                 PunchFile(t) = PunchFile(t + 1) ' Pull the rest of the punches down
             Next
             ReDim Preserve PunchFile(UBound(PunchFile) - 1) ' Get rid of last one
+            ReDim OrigPunchFile(UBound(PunchFile)) ' The delete is saved straight to disk
+            For t = 1 To UBound(PunchFile)
+                OrigPunchFile(t) = PunchFile(t)
+            Next
             RemoveBlankLines()
+            WritePunchFile() ' Save file
+            ExtendPunchFile() ' Add one spare line for a new punch entry
             ShowPunchFile()
 
             ShowPunchFile()
@@ -951,11 +957,14 @@ Class PunchValues
             ReDim Preserve PunchFile(UBound(PunchFile) - 1) ' Get rid of last one
             ' The delete is saved straight to disk together with any other unsaved edits, and the
             ' reload resets OrigPunchFile.
+            ReDim OrigPunchFile(UBound(PunchFile)) ' Else the change check in the save reverts the delete
+            For t = 1 To UBound(PunchFile)
+                OrigPunchFile(t) = PunchFile(t)
+            Next
             WritePunchFile() ' Save file
             LoadPunchFile() ' Re-read file from disc in original sequence.
             ExtendPunchFile() ' Add one spare line for a new punch entry
             ShowPunchFile()
-            VScroll1.Maximum = VScroll1.Maximum - 1 : PunchEndLine = PunchEndLine - 1
             ShowPunchFile()
         End If
 
@@ -1412,7 +1421,7 @@ Class PunchValues
         FName = Dir(FName)
         ' If Dir does not return this name, nothing is read, and PunchFile, PunchFileOpened and
         ' PunchEndLine stay as they were.
-        If FName <> "PunchNums.txt" Then Exit Sub ' Not in this folder
+        If UCase(FName) <> "PUNCHNUMS.TXT" Then Exit Sub ' Not in this folder
 
         Dim Punch As String, s, FN As Integer
         FN = FreeFile()
@@ -1535,11 +1544,14 @@ Endmark2:
         UpdateLine() ' Need UPDATE AS COMMENT IS UNSORTED AT THIS STAGE
         OldPunchIDcode = PunchIDcode
         ReDim SortFile(1) : ReDim PunchIndex1(1)
-        For s = 4 To UBound(PunchFile) - 1
+        Dim LastLine As Integer = UBound(PunchFile) - 1
+        CURRENT_LINE = PunchFile(LastLine) : GetTabDelimitedText()
+        If MnuAddPunch.IsChecked And BYTE0 = "" Then LastLine -= 1 ' Leave the spare entry line in place
+        For s = 4 To LastLine
             SortString = PunchFile(s)
             AddString2SortFile()
         Next
-        For s = 4 To UBound(PunchFile) - 1
+        For s = 4 To LastLine
             PunchFile(s) = SortFile(s - 3)
         Next
         ' The punch that was on show is reselected by its code, since its line number has likely
@@ -1617,6 +1629,7 @@ Endmark2:
 
     Private Sub Text4_KeyPress(sender As Object, e As Input.KeyEventArgs) Handles Text4.PreviewKeyDown
         Text4Char = e.Key.ToString() ' Do some processing in the KeyUp sub
+        If (e.Key >= Key.D0 And e.Key <= Key.D9) Or (e.Key >= Key.NumPad0 And e.Key <= Key.NumPad9) Then Text4Char = Right(Text4Char, 1)
     End Sub
 
     Private Sub Text4_KeyUp(sender As Object, e As Input.KeyEventArgs) Handles Text4.PreviewKeyUp
