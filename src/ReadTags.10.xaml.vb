@@ -417,21 +417,26 @@ Partial Public Class ReadTags
             SavedCourse(RETURNOUT).FileTime = BYTE9
             SavedCourse(RETURNOUT).FileCourse = BYTE5
             ReDim SavedCourse(RETURNOUT).FileLines(0)
-            READFILENUMBER = FreeFile()
-            FileOpen(READFILENUMBER, PARENTPATH & "\" & THISFILENAME,
-                OpenMode.Input)
+            If My.Computer. _
+            FileSystem.FileExists(PARENTPATH & "\" & THISFILENAME) Then
 
-            While Not EOF(READFILENUMBER)
+                READFILENUMBER = FreeFile()
+                FileOpen(READFILENUMBER, PARENTPATH & "\" & THISFILENAME,
+                    OpenMode.Input)
 
-                CURRENT_LINE = LineInput(READFILENUMBER)
-                ReDim Preserve ScoredRamLines(UBound(ScoredRamLines) + 1)
-                ScoredRamLines(UBound(ScoredRamLines)) = CURRENT_LINE
-                ReDim Preserve SavedCourse(RETURNOUT).FileLines(UBound(SavedCourse(RETURNOUT).FileLines) + 1)
-                SavedCourse(RETURNOUT).FileLines(UBound(SavedCourse(RETURNOUT).FileLines)) = CURRENT_LINE
+                While Not EOF(READFILENUMBER)
 
-            End While
+                    CURRENT_LINE = LineInput(READFILENUMBER)
+                    ReDim Preserve ScoredRamLines(UBound(ScoredRamLines) + 1)
+                    ScoredRamLines(UBound(ScoredRamLines)) = CURRENT_LINE
+                    ReDim Preserve SavedCourse(RETURNOUT).FileLines(UBound(SavedCourse(RETURNOUT).FileLines) + 1)
+                    SavedCourse(RETURNOUT).FileLines(UBound(SavedCourse(RETURNOUT).FileLines)) = CURRENT_LINE
 
-            FileClose(READFILENUMBER)
+                End While
+
+                FileClose(READFILENUMBER)
+
+            End If
 
             SUBMESSAGE = "ReadTags.LoadCourseTag2Ram"
             If Err.Number <> 0 Then ADDtoLOG()
