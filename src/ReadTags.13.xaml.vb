@@ -212,9 +212,9 @@ Partial Public Class ReadTags
                 ComboLines(UBound(ComboLines)) = TestValue2
 
             Else 'not found
-                ' Drops 7 characters (the keyword and a space) and keeps the 3-character ID.
+                ' Uses the ID isolated above for either kind of line.
                 ' ExtractPunchNumber then appends the paper and punch numbers.
-                BYTE0 = Strings.Left(Right(FieldCell, Len(FieldCell) - 7), 3) 'isolating the ID no
+                BYTE0 = IDNo 'isolating the ID no
                 ExtractPunchNumber()
                 TestValue2 = FieldCell & " " & BYTE0
                 If InStr(FieldCell, "Insert") = 0 Then
