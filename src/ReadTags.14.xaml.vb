@@ -67,8 +67,8 @@ Partial Public Class ReadTags
                     Else
                         SlashPos = InStrRev(FilePath, "\")
                         TagName = Microsoft.VisualBasic.Right(FilePath, Len(FilePath) - SlashPos)
+                        MinimalName = MinimalName & TagName & ","
                     End If
-                    MinimalName = MinimalName & TagName & ","
                 Next
             End If
         Next
@@ -106,6 +106,7 @@ Partial Public Class ReadTags
             Do
                 Count = InStr(15, DeleteList, ",")
                 If Microsoft.VisualBasic.Len(DeleteList) < 3 Then Exit Do
+                Found = False
                 For Each FilePath In UniqueTagDirList
                     Count = InStrRev(FilePath, "\")
                     MinimalName = Microsoft.VisualBasic.Right(FilePath, Len(FilePath) - Count)
@@ -115,8 +116,10 @@ Partial Public Class ReadTags
                         ' next entry's leading one: ",A,B," with "A" at Count 1 becomes ",B,".
                         DeleteList = Microsoft.VisualBasic.Left(DeleteList, Count - 1) & Microsoft.VisualBasic.Right(DeleteList, Len(DeleteList) - Count - 0 - Microsoft.VisualBasic.Len(MinimalName))
                         FileIO.FileSystem.DeleteFile(FilePath)
+                        Found = True
                     End If
                 Next
+                If Not Found Then Exit Do
             Loop
         End If
         ListScoredDirectory()
@@ -161,6 +164,7 @@ Partial Public Class ReadTags
         Dim TagName As String
         Dim Count As Integer
         Dim R As String = ""
+        Dim EditPaths As String = ""
         For Each X In FileIO.FileSystem.GetDirectories(PARENTPATH)
             Count = InStrRev(X, "\")
             FILE = Microsoft.VisualBasic.Right(X, Len(X) - Count)
@@ -184,6 +188,7 @@ Partial Public Class ReadTags
                     ' They are kept for now and listed in R as "name, ".
                     If Microsoft.VisualBasic.UCase(Microsoft.VisualBasic.Left(TagName, 4)) = "EDIT" Then
                         R = R & TagName & ", "
+                        EditPaths = EditPaths & Filex & vbTab
                     Else
                         FileIO.FileSystem.DeleteFile(Filex)
                     End If
@@ -203,10 +208,11 @@ Partial Public Class ReadTags
                     ' This drops the name and its ", " separator: "EDIT1, EDIT2, " becomes "EDIT2,
                     ' ".
                     R = Microsoft.VisualBasic.Right(R, Len(R) - Count - 1)
-                    ' The path is rebuilt under the exact "ScoredTags" directory, even though the
-                    ' kept files were collected from every directory whose name starts with
-                    ' "ScoredTags".
-                    PARFILE = PARENTPATH & "\" & "ScoredTags" & "\" & TagName
+                    ' The path is taken from the kept files' full paths, in the same order as R, so
+                    ' each file is deleted from the directory it was collected from.
+                    Count = InStr(EditPaths, vbTab)
+                    PARFILE = Microsoft.VisualBasic.Left(EditPaths, Count - 1)
+                    EditPaths = Microsoft.VisualBasic.Mid(EditPaths, Count + 1)
                     FileIO.FileSystem.DeleteFile(PARFILE)
                 Loop
             End If
