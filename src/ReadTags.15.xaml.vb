@@ -323,6 +323,7 @@ ADDOFROTERRAN:
                 Call StripToTab()
                 Exit For
             End If
+            CURRENT_LINE = ""
         Next I
 
         UnScoredTagList = CURRENT_LINE & ","
@@ -364,7 +365,7 @@ ADDOFROTERRAN:
                     ReDim Preserve SCOREDDIRECTORYFILENAMES(UBound(SCOREDDIRECTORYFILENAMES) + 1)
                     I = InStrRev(WORK_LINE, "\")
                     FILENAMEFIELD = Microsoft.VisualBasic.Right(WORK_LINE, Len(WORK_LINE) - I)
-                    SCOREDDIRECTORYFILENAMES(UBound(SCOREDDIRECTORYFILENAMES)) = FILENAMEFIELD
+                    SCOREDDIRECTORYFILENAMES(UBound(SCOREDDIRECTORYFILENAMES)) = "\" & FILENAMEFIELD
                 End If
                 I = InStr(1, WORK_LINE, "\" & LocalTeam & "_", CompareMethod.Text)   'case insensitive search
                 If I <> 0 Then
