@@ -46,7 +46,7 @@ Partial Public Class ReadTags
         Print(II, WRITE_LINE & vbNewLine)
         WRITE_LINE = "False"
         ' On load, this line sets MnuDummyPrint.
-        If KillPrint.Visibility = Windows.Visibility.Visible Then WRITE_LINE = "True"
+        If MnuDummyPrint.IsChecked Then WRITE_LINE = "True"
         Print(II, WRITE_LINE & vbNewLine)
         If MnuAllBrief.IsChecked Then
             ' Load compares this exact text, so any change to the wording turns the option off.
