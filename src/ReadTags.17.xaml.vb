@@ -278,7 +278,7 @@ Partial Public Class ReadTags
         DEFAULTFINISHTIME = Label2.Content.ToString
         ' With one course row or fewer, Frame11 is shown grey whatever the lookup found.
         If UBound(CourseInfo) <= 1 Then Frame11.Background = New SolidColorBrush(Color.FromRgb(224, 224, 224))
-        MYBRUSH = New SolidColorBrush(Color.FromRgb(0, 0, 255))
+        MYBRUSH = New SolidColorBrush(Color.FromRgb(255, 0, 0))
         If Not Check2.IsChecked And Frame11.Background.ToString = MYBRUSH.ToString Then
             SPLASH(2000, "Defsound", "Course " & CURRENTCOURSE & " not found." & vbCrLf & "Using default Course 0.")
         End If
