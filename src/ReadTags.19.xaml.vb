@@ -295,7 +295,7 @@ Partial Public Class ReadTags
         If Brief_OverRide Then
             If RawNumber = ManualBriefLine Then 'if this is the manual brief line
 
-                ThisReason = "Manual BRIEF allowed."
+                ThisReason = "Manual BRIEF accepted here."
                 AfterFinishScore = 0
                 FinishScore = 0
                 NoBrief = False
