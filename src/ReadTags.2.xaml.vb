@@ -266,7 +266,7 @@ NoMoreChecks:
         ' that row entirely, and any other row gets a "Delete" prefix.
         If Microsoft.VisualBasic.Left(SearchText, 6) = "Delete" Then
             NextText = Microsoft.VisualBasic.Right(SearchText, Len(SearchText) - 6)
-            ColonPos = InStr(SearchText, "(")
+            ColonPos = InStr(NextText, "(")
             If ColonPos <> 0 Then NextText = Microsoft.VisualBasic.Left(NextText, ColonPos - 1)
             EDITTAGLINES(CLICKLINE - 2) = NextText
         Else
