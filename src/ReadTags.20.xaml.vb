@@ -14,8 +14,8 @@ Partial Public Class ReadTags
         If UBound(PunchesAdded) > 0 Then
             'find the team start line
             Dim lenmessage As String = ""
-            ' Leaving here also skips the brief notes, the duplicate message and the error log.
-            If FirstTagPrintLine >= UBound(TAGLINES) Then Exit Sub
+            ' The added punches are only scored when written tag lines follow the first print line.
+            If FirstTagPrintLine < UBound(TAGLINES) Then
             lenmessage = TAGLINES(FirstTagPrintLine)
             For K = 1 To UBound(PunchesAdded)
                 'find any similar punch earlier in the tag
@@ -87,6 +87,7 @@ Partial Public Class ReadTags
                     ReDim Preserve TAGLINES(UBound(TAGLINES) + 1)
                 End If
             Next K
+            End If
         End If
         'now add in the OverRide line if the brief was manually accepted
         If Brief_OverRide Then
