@@ -185,7 +185,7 @@ Partial Public Class ReadTags
                 Do
                     StripToComma()
                     If BYTE0 = "" Then Exit Do
-                    If InStr(1, OUTPUT, BYTE0 & ",", vbTextCompare) = 0 Then
+                    If InStr(1, "," & OUTPUT, "," & BYTE0 & ",", vbTextCompare) = 0 Then
                         LocalScore = 0
                         Exit Do
                     End If
@@ -255,7 +255,7 @@ Partial Public Class ReadTags
                 StripToTab()
                 ' A BONUSC rule names one code and pays its points if that code appears anywhere
                 ' in the punch list.
-                If InStr(1, OUTPUT, BYTE0 & ",", vbTextCompare) = 0 Then LocalScore = 0
+                If InStr(1, "," & OUTPUT, "," & BYTE0 & ",", vbTextCompare) = 0 Then LocalScore = 0
                 If LocalScore <> 0 Then
                     TAGLINES(UBound(TAGLINES)) = vbTab & "BONUSC Points =" & vbTab & LocalScore & vbTab & "(Valid Punches = " & BYTE0 & ")"
                     ReDim Preserve TAGLINES(UBound(TAGLINES) + 1)
