@@ -125,7 +125,7 @@ Partial Public Class ReadTags : Inherits System.Windows.Window
             For UPLIMIT = 1 To UBound(TeamAddedPunches)
                 BYTE0 = TeamAddedPunches(UPLIMIT)
                 '** Does Team line contain each Teamaddedpunch.?
-                If InStr(1, BYTE1, BYTE0, 1) = 0 Then BYTE1 = Microsoft.VisualBasic.Left(BYTE1, I - 1) & BYTE0
+                If InStr(1, BYTE1, BYTE0, 1) = 0 Then BYTE1 = Microsoft.VisualBasic.Left(BYTE1, I - 1) & BYTE0 : I = Len(BYTE1)
                 '** Make sure scores reset to zero for both existing and new teammember punches.
                 If UBound(TeamCompoundLines) > 1 Then
                     For MULTIPLE = 1 To UBound(TeamCompoundLines) - 1
@@ -429,9 +429,8 @@ Partial Public Class ReadTags : Inherits System.Windows.Window
             CheckPathOnNet()
             If PathIsOffLine Then Continue For Else Me.Cursor = Cursors.Arrow : RogaineID.DoEvents()
             THISPATH = PARENTPATH
-            ' A target that is online but missing stops the loop, so later targets are not written
-            ' this time.
-            If Not My.Computer.FileSystem.DirectoryExists(THISPATH) Then RemoveNetsOnLine() : Exit For
+            ' A target that is online but missing is skipped, and the loop goes on to the next target.
+            If Not My.Computer.FileSystem.DirectoryExists(THISPATH) Then RemoveNetsOnLine() : Continue For
             DoesDirectoryExist()
             If DIREXISTS = False Then
                 DUMMYLINE = PARENTPATH & "\" & "RawTags"
