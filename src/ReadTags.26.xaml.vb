@@ -49,9 +49,8 @@ Partial Public Class ReadTags
                 RogaineID.DoEvents()
                 If My.Computer.FileSystem.DirectoryExists(PARENTPATH) = False Then 'it has gone offline
                     RemoveNetsOnLine()
-                    ' Exit For ends the whole pass, so folders later in the list get nothing for
-                    ' this tag.
-                    Exit For
+                    ' Only this folder is skipped, and the loop goes on to the next folder.
+                    GoTo NEXTFOLDER1
                 End If
                 'Folders are saved to the Parentfolder network
                 DIRNAME = "RawTags"
@@ -119,6 +118,7 @@ Partial Public Class ReadTags
                 Me.Cursor = System.Windows.Input.Cursors.Wait
                 RogaineID.DoEvents()
             End If
+NEXTFOLDER1:
         Next NetIndex
 
         '==============================================================================
@@ -169,7 +169,7 @@ Partial Public Class ReadTags
                 RogaineID.DoEvents()
                 If My.Computer.FileSystem.DirectoryExists(PARENTPATH) = False Then 'it has gone offline
                     RemoveNetsOnLine()
-                    Exit For
+                    Continue For
                 End If
                 DoesDirectoryExist()
                 If DIREXISTS = False Then 'create folder if necessary
@@ -351,8 +351,8 @@ NEXTFOLDER2:
     End Sub
 
     ''' <summary>
-    ''' Uses the same marker name as CheckPathOnNet, but looks for it in PARENTPATH itself rather
-    ''' than in HoldPath, and deletes it there.
+    ''' Uses the same marker name as CheckPathOnNet, looks for it in HoldPath as CheckPathOnNet
+    ''' does, and deletes it there.
     ''' </summary>
     Private Sub RemoveNetsOnLine()
         If ERRORTRAP Then On Error Resume Next
@@ -374,7 +374,7 @@ NEXTFOLDER2:
         If HoldFirst <> 0 Then
             BYTE1 = Strings.Left(BYTE1, HoldFirst - 1)
         End If
-        FileSize = PARENTPATH & "\" & BYTE1 & ".txt"
+        FileSize = HoldPath & "\" & BYTE1 & ".txt"
 
         FILEEXIST = FileIO.FileSystem.FileExists(FileSize)
         If FILEEXIST = True Then 'network file exists
@@ -441,7 +441,7 @@ NEXTFOLDER2:
                 NewFile = True
             ElseIf RootName = "XLS" Then
                 NewFile = True
-            ElseIf RootName = "PUNCH_LOG" Then
+            ElseIf CustomFileString = "PUNCH_LOG" Then
                 NewFile = True
             End If
             If NewFile = True Then
