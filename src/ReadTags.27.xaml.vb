@@ -54,8 +54,8 @@ Partial Public Class ReadTags
                 TAGTEAMNUMBER = Strings.Left(CONDENSED, Colon - 1)
             End If
             Colon = CInt(Val(InStrRev(CONDENSED, "_")))
-            ' Keeps Len - Colon - 1 characters from the right, which is one fewer than follow the
-            ' last underscore.
+            ' Keeps Len - Colon - 1 characters from the right, skipping the space that follows the
+            ' underscores in a raw file name such as "42_____ ABCD".
             TAGIDALPHA = Right(CONDENSED, Len(CONDENSED) - Colon - 1)
             TAGID = Dec2Hex(Alpha2Dec(TAGIDALPHA).ToString)
             ' Pads to six hex digits, so "A3F" becomes "000A3F". Longer values keep only their
@@ -92,6 +92,7 @@ Partial Public Class ReadTags
             RawSortIndex(1) = RawRank
             ReDim Preserve RawSortFile(2)
             ReDim Preserve RawSortIndex(2)
+            Exit Sub
         End If
 
         'first find where the new one fits
