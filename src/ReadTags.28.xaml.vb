@@ -110,7 +110,7 @@ Partial Public Class ReadTags
 
         'IF ALL TAG LINES MATCH EXACTLY THEN DON'T BOTHER
 
-        If DIFFLINES >= 0 And NUMBERNEWLINES = 0 And DIFFERENTLINES = 0 Then
+        If DIFFLINES = 0 And NUMBERNEWLINES = 0 And DIFFERENTLINES = 0 Then
             ' This routine only ever sets the flag to True, never back to False.
             SameRawTagExists = True
         Else
@@ -182,14 +182,14 @@ Partial Public Class ReadTags
                     ElseIf MSBACTION = 2 Then
                         'CHECK EACH ENTRY.  IF IT EXISTS IN THE MEMORY ALREADY THEN DECLARE A
                         ' BOOLEAN DUPE TO TRUE, IF NOT FALSE
-                        For I = 2 To (UBound(TAGFILE) - 2)
-                            CURRENTSTORE = TAGFILE(I)
+                        For I = 2 To (UBound(TEMPSTORE) - 2)
+                            CURRENTSTORE = TEMPSTORE(I)
                             Dim FoundDupe As Boolean = False
                             SAVEDSKIP = ""
-                            For J = 2 To (UBound(TEMPSTORE) - 1)
-                                SAVEDSKIP = TEMPSTORE(J)
+                            For J = 2 To (UBound(TAGFILE) - 1)
+                                SAVEDSKIP = TAGFILE(J)
                                 If SAVEDSKIP = "END" Then Exit For
-                                If CURRENTSTORE = TEMPSTORE(J) Then
+                                If CURRENTSTORE = TAGFILE(J) Then
                                     FoundDupe = True
                                     Exit For
                                 End If
@@ -197,9 +197,9 @@ Partial Public Class ReadTags
                             'CREATE NEW TAG FILE WITHOUT ANY DUPLICATES
                             If FoundDupe = False Then
                                 'carry forward
-                                If AlreadyScored(UBound(AlreadyScored)) <> SAVEDSKIP Then
+                                If AlreadyScored(UBound(AlreadyScored)) <> CURRENTSTORE Then
                                     ReDim Preserve AlreadyScored(UBound(AlreadyScored) + 1)
-                                    AlreadyScored(UBound(AlreadyScored)) = SAVEDSKIP
+                                    AlreadyScored(UBound(AlreadyScored)) = CURRENTSTORE
                                 End If
                             End If
                         Next I
