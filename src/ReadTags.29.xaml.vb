@@ -211,7 +211,7 @@ NEXTONE:
                     Next
                     FailedPunches(X) = BYTE0
                     BYTE0 = ""
-                    GoTo CROSSCHECK
+                    GoTo TRYAGAIN
                 End If
             Next
 
