@@ -143,9 +143,11 @@ Partial Public Class ReadTags
 
                     End If
                     ComboON = False
+                    KillDTPicker = False
 
                     GoTo PROC_EXIT
                 Else
+                    KillDTPicker = False
                     GoTo PROC_EXIT
 
                 End If
