@@ -177,7 +177,7 @@ Partial Public Class ReadTags
 
             ' A date far in the past makes a file missing locally compare as older than any
             ' network copy.
-            Qa2 = "15/01/1895 1:00:00 AM"
+            Qa2 = New DateTime(1895, 1, 15, 1, 0, 0).ToString
             If FileIO.FileSystem.FileExists(PathName & "\" & Qa1) Then Qa2 = FileDateTime(PathName & "\" & Qa1).ToString
 
             ReDim Preserve HomeFiles(UBound(HomeFiles) + 1)
@@ -271,13 +271,13 @@ Partial Public Class ReadTags
             ' HomeFiles(AR).
             For AR = 1 To NumNATTOUT
 
-                If UBound(NetRootFiles, 2) < 2 Then
+                If UBound(NetRootFiles, 2) < 1 Then
                     HomeFiles(AR).Used = True
                     Exit For
                 End If
 
                 Xc = InStr(QA3, ",", vbTextCompare)
-                If Xc = 1 Then Exit For
+                If Xc <= 1 Then Exit For
 
                 Qa1 = Microsoft.VisualBasic.Left(QA3, Xc - 1)
                 QA3 = Microsoft.VisualBasic.Right(QA3, Len(QA3) - Xc)
@@ -311,7 +311,13 @@ Partial Public Class ReadTags
                 Next I
 
                 If AR > UBound(HomeFiles) Then Exit For
-                If HomeFiles(AR).Used = False Then ReDim Preserve HomeFiles(UBound(HomeFiles) - 1)
+                If HomeFiles(AR).Used = False Then
+                    For RC = AR To UBound(HomeFiles) - 1
+                        HomeFiles(RC) = HomeFiles(RC + 1)
+                    Next
+                    ReDim Preserve HomeFiles(UBound(HomeFiles) - 1)
+                    AR = AR - 1
+                End If
 
             Next
 
@@ -467,8 +473,13 @@ Partial Public Class ReadTags
                             If dif = True Then
 
                                 'Update them
-                                If FileIO.FileSystem.FileExists(BYTE4) Then FileIO.FileSystem.DeleteFile(BYTE4)
-                                FileIO.FileSystem.CopyFile(BYTE3, BYTE4, True)
+                                FileIO.FileSystem.CopyFile(BYTE3, BYTE4 & ".tmp", True)
+                                If Err.Number = 0 Then
+                                    If FileIO.FileSystem.FileExists(BYTE4) Then FileIO.FileSystem.DeleteFile(BYTE4)
+                                    FileIO.FileSystem.MoveFile(BYTE4 & ".tmp", BYTE4, True)
+                                ElseIf FileIO.FileSystem.FileExists(BYTE4 & ".tmp") Then
+                                    FileIO.FileSystem.DeleteFile(BYTE4 & ".tmp")
+                                End If
 
                                 ' Reached only when ERRORTRAP turned errors off; clearing lets the
                                 ' remaining files still be tried.
