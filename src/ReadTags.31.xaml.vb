@@ -77,8 +77,8 @@ Partial Public Class ReadTags
                         End If
                     Else
                         ' get rid of out-of-date file 
-                        For TransferIndex2 = TransferIndex To UBound(HomeFiles(FN).FilesOnNet)
-                            HomeFiles(FN).FilesOnNet(TransferIndex2 - 1) = HomeFiles(FN).FilesOnNet(TransferIndex2)
+                        For TransferIndex2 = TransferIndex To UBound(HomeFiles(FN).FilesOnNet) - 1
+                            HomeFiles(FN).FilesOnNet(TransferIndex2) = HomeFiles(FN).FilesOnNet(TransferIndex2 + 1)
                         Next TransferIndex2
                         If UBound(HomeFiles(FN).FilesOnNet) > 2 Then
                             ReDim Preserve HomeFiles(FN).FilesOnNet(UBound(HomeFiles(FN).FilesOnNet) - 1)
