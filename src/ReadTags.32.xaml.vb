@@ -254,7 +254,7 @@ ENDJ1:
         FileIO.FileSystem.CopyFile(LONGFILE, NEWRAWFILE)        'put the rawfile into the rawtags directory Ready to score
         ' The source is deleted only after the copy, so the file leaves SimulTags once it is in
         ' RawTags.
-        FileIO.FileSystem.DeleteFile(LONGFILE)
+        If Err.Number = 0 Then FileIO.FileSystem.DeleteFile(LONGFILE)
         ' The timer is off while scoring runs and is turned back on at the end of ScoreSimulTag,
         ' so ticks cannot start a second scoring run in between.
         Timer8.IsEnabled = False
