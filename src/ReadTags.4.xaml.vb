@@ -14,6 +14,7 @@ Partial Public Class ReadTags
         'Re-scores all tags in this File.
         'Could be large number so certain errors are deferred to future re-scoring.
         Dim Preview_Check5 As Boolean
+        Dim Rescore_Started As Boolean
         If ERRORTRAP Then On Error Resume Next
         InsertedLine = ","
         ManualBriefWarning = False
@@ -45,8 +46,9 @@ Partial Public Class ReadTags
             Label11.Visibility = Windows.Visibility.Hidden
             Label12.Visibility = Windows.Visibility.Hidden
             ' Check5 is cleared for the whole run and restored after the loop. That restore is
-            ' only reached when Check2 is still checked.
+            ' reached whenever this branch was taken at the start of the run.
             Preview_Check5 = Check5
+            Rescore_Started = True
             Check5 = False
             Label1.Background = New SolidColorBrush(Color.FromRgb(0, 0, 0))
             Label1.Foreground = New SolidColorBrush(Color.FromRgb(255, 255, 255))
@@ -210,7 +212,7 @@ Partial Public Class ReadTags
             If ProgressBarOK = False Then Exit For
         Next
 
-        If Check2.IsChecked = True Then
+        If Rescore_Started = True Then
             List1.SelectedItems.Clear()
             Command7.Content = "Rescore selected Tag -"
             Call Delay(500)
