@@ -469,9 +469,9 @@ Partial Public Class ReadTags
                             CHECKTAG = PUNCHCORRECTIONS(J)
 
                             ' A later log line for the same tag overwrites the earlier one. The
-                            ' first three characters of the stored entry are compared with the
-                            ' whole tag, so only three-character tags can match.
-                            If Microsoft.VisualBasic.Left(CHECKTAG, 3) = BYTE1 Then
+                            ' stored entry's text up to and including its tab is compared with
+                            ' the whole tag followed by a tab.
+                            If Microsoft.VisualBasic.Left(CHECKTAG, Len(BYTE1) + 1) = BYTE1 & vbTab Then
                                 PUNCHCORRECTIONS(J) = BYTE1 & vbTab & CORRECTIONTIME
                                 EXISTS = True
                                 Exit For
