@@ -83,10 +83,11 @@ Partial Public Class ReadTags
                     Add2List = Microsoft.VisualBasic.Right(foundFile, Len(foundFile) - H)
                     BYTE7 = Add2List
 
+                    Dim FileWithdrawn As Boolean = False
                     LoadScoredTag2RAM()
                     For q = 1 To UBound(ScoredRamLines)
                         BYTE6 = ScoredRamLines(q) '------------------
-                        If InStr(BYTE6, "Withdrawn.", CompareMethod.Text) Then WithdrawnTeam = True 'used to isolate Short Course teams.
+                        If InStr(BYTE6, "Withdrawn.", CompareMethod.Text) Then FileWithdrawn = True 'used to isolate Short Course teams.
 
                     Next 'q
 
@@ -96,6 +97,7 @@ Partial Public Class ReadTags
                         ReDim Preserve DifferentFiles(UBound(DifferentFiles) + 1)
                         DifferentFiles(UBound(DifferentFiles)) = Add2List
                         MissedPunchString &= Add2List & Chr(9)
+                        If FileWithdrawn Then WithdrawnTeam = True
 
                     Else
                         ' A name containing "(" is rebuilt from the part before its first "_" plus
@@ -113,6 +115,7 @@ Partial Public Class ReadTags
                                 ReDim Preserve DifferentFiles(UBound(DifferentFiles) + 1)
                                 DifferentFiles(UBound(DifferentFiles)) = Add2List
                                 MissedPunchString &= Add2List & Chr(9)
+                                If FileWithdrawn Then WithdrawnTeam = True
                             End If
 
                         End If
@@ -238,7 +241,7 @@ Partial Public Class ReadTags
                         Do
                             If Microsoft.VisualBasic.Left(Code8, 1) = "," Then Code8 = Right(Code8, Len(Code8) - 1)
                             H = InStr(Code8, "," & BYTE0 & ",")
-                            H = InStr(Code8, BYTE0 & ",")
+                            H = InStr("," & Code8, "," & BYTE0 & ",")
 
 
                             If H = 0 Then Exit Do
