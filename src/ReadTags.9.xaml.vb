@@ -356,7 +356,7 @@ Partial Public Class ReadTags
         BYTE9 = "" ' default time if no rawtag file exists yet
         EXISTINGINDEX = 0
         If My.Computer.FileSystem.FileExists(PARENTPATH & "\RawTags\" & CONDENSED & ".raw") Then
-            BYTE9 = FileIO.FileSystem.GetFileInfo("RawTags\" & CONDENSED & ".raw").LastWriteTime.ToString
+            BYTE9 = FileIO.FileSystem.GetFileInfo(PARENTPATH & "\RawTags\" & CONDENSED & ".raw").LastWriteTime.ToString
         End If
         ' searching for requested rawtag in saved raw archive
         For SPINCOURSE = 1 To UBound(SavedRaw)
@@ -388,6 +388,7 @@ Partial Public Class ReadTags
             If EXISTINGINDEX = 0 Then
                 ReDim Preserve SavedRaw(UBound(SavedRaw) + 1)
                 EXISTINGINDEX = UBound(SavedRaw)
+                SavedRaw(EXISTINGINDEX).FileName = BYTE7
             End If
             SavedRaw(EXISTINGINDEX).FileTime = BYTE9
             ' Resetting to index 0 makes the cached lines start at index 1, matching TAGFILE.
