@@ -52,7 +52,7 @@ Partial Public Class RogaineID
             PosY = InStr(1, EventsPublicDocPath, "Documents and Settings", CompareMethod.Text)
             If PosY <> 0 Then
                 PosY = InStr(PosY + 1, MYDOCSPATH, "\", CompareMethod.Binary)
-                MYDOCSPATH = EventsPublicDocPath & "\Public Documents"
+                MYDOCSPATH = Microsoft.VisualBasic.Left(EventsPublicDocPath, PosY - 1) & "\Public Documents"
             End If
 
 
@@ -258,7 +258,7 @@ Redo1:
 
             ' After the call, PARENTPATH is either the new event folder or PreviousPath restored
             ' after a failure.
-            If PARENTPATH <> EXECURDIR Then
+            If PARENTPATH = RogaineEventsFolder & "\" & NewEventName AndAlso FileIO.FileSystem.DirectoryExists(PARENTPATH & "\Archive") AndAlso FileIO.FileSystem.DirectoryExists(PARENTPATH & "\TeamData") Then
                 'Offer to run it now
                 MESSAGEACTIVE = True
                 answer = "Your RogaineSCORE Program has been installed, " & " " & vbNewLine
@@ -321,7 +321,11 @@ Skip1:
         If DIREXISTS = False Then
             'Create a new event folder
             DUMMYLINE = RogaineEventsFolder & "\" & NewEventName
-            FileIO.FileSystem.CreateDirectory(DUMMYLINE)
+            Try
+                FileIO.FileSystem.CreateDirectory(DUMMYLINE)
+            Catch ex As Exception
+                DidFail = True
+            End Try
             If Err.Number <> 0 Then
                 'Can't create a directory
                 Err.Clear()
@@ -338,7 +342,11 @@ Skip1:
         If DIREXISTS = False Then
             'Create a new event folder
             DUMMYLINE = PARENTPATH & "\Archive"
-            FileIO.FileSystem.CreateDirectory(DUMMYLINE)
+            Try
+                FileIO.FileSystem.CreateDirectory(DUMMYLINE)
+            Catch ex As Exception
+                DidFail = True
+            End Try
             If Err.Number <> 0 Then
                 'Can't create a directory
                 Err.Clear()
@@ -352,7 +360,11 @@ Skip1:
         If DIREXISTS = False Then
             'Create a new event folder
             DUMMYLINE = PARENTPATH & "\TeamData"
-            FileIO.FileSystem.CreateDirectory(DUMMYLINE)
+            Try
+                FileIO.FileSystem.CreateDirectory(DUMMYLINE)
+            Catch ex As Exception
+                DidFail = True
+            End Try
             If Err.Number <> 0 Then
                 'Can't create a directory
                 Err.Clear()
@@ -429,7 +441,11 @@ Skip1:
         timeis = Now()
         ' Get a listing of the folder's contents.
         Dim theFiles As Array
-        theFiles = System.IO.Directory.GetFiles(DefFder)
+        Try
+            theFiles = System.IO.Directory.GetFiles(DefFder)
+        Catch ex As Exception
+            theFiles = New String() {}
+        End Try
         'Search for the file name
         Laste = ""
         'File date request
