@@ -270,22 +270,25 @@ Partial Public Class RogaineID
         If ERRORTRAP Then On Error Resume Next
         'TA8824 (UART) incoming data has arrived put it into BUFFER
         Dim sp As SerialPort
-        ' SerialPort raises DataReceived on a worker thread, so BUFFER is appended here but all
-        ' window work is passed to the Dispatcher.
+        ' SerialPort raises DataReceived on a worker thread, so the data is read here but BUFFER
+        ' and all window work are handled through the Dispatcher.
         sp = CType(sender, SerialPort)
         Dim sVAL As String
         sVAL = sp.ReadExisting
-        BUFFER = BUFFER + sVAL                                  'add new data to the end  of BUFFER
-        ' BUFFER keeps growing across events. Either the "^" marker or "Connected" in any letter
-        ' case counts as the reader's reply.
-        If InStr(BUFFER, "^") Or InStr(BUFFER, "Connected", CompareMethod.Text) Then
-            COMCONNECTED = True                              'this is a intial comconnect
-            Me.Dispatcher.BeginInvoke(DispatcherPriority.Normal, New UpdateUI(AddressOf ConnectionFound))
-        Else
-            Me.Dispatcher.BeginInvoke(DispatcherPriority.Normal, New UpdateUI(AddressOf DataReceived))
-        End If
+        Me.Dispatcher.BeginInvoke(DispatcherPriority.Normal, New Action(Of String)(AddressOf BufferReceived), sVAL)
         SUBMESSAGE = "RogaineID.DataReceived"
         If Err.Number Then ADDtoLOG()
+    End Sub
+    Private Sub BufferReceived(ByVal sVAL As String)
+        BUFFER = BUFFER + sVAL                                  'add new data to the end  of BUFFER
+        ' BUFFER keeps growing across events. While a search is running, either the "^" marker or
+        ' "Connected" in any letter case counts as the reader's reply.
+        If PortIndex <> 0 And (InStr(BUFFER, "^") <> 0 Or InStr(BUFFER, "Connected", CompareMethod.Text) <> 0) Then
+            COMCONNECTED = True                              'this is a intial comconnect
+            ConnectionFound()
+        Else
+            DataReceived()
+        End If
     End Sub
     Private Sub ConnectionFound()                       '
         If ERRORTRAP Then On Error Resume Next
@@ -509,6 +512,7 @@ Partial Public Class RogaineID
                 [BYTE](UBound([BYTE])) = LINE
             Loop
             FileClose(FF)
+            If UBound([BYTE]) < 7 Then ReDim Preserve [BYTE](7)
         Else
             ReDim [BYTE](7)
             [BYTE](1) = "SCORED FILE" & vbTab & "True" & vbTab & "1" & vbTab & "1" & vbTab & "KeepTags"
