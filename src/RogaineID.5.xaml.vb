@@ -360,8 +360,9 @@ Partial Public Class RogaineID
         Next
         For X = 1 To UBound(OPENWINDOW)
             BYTE8 = OPENWINDOW(X).Name.ToString         'Saturday, 27 April, 2013
-            ' This is reset to True for every window, so the value left when the loop ends comes
-            ' from the last window examined.
+            ' Once a window has cleared QuitButton, the loop stops so that the abort is kept.
+            ' Otherwise it is reset to True for the next window.
+            If X > 1 And QuitButton = False Then Exit For
             QuitButton = True
             If Not CALLINGFORM.Equals(Me) Then      'if they are already the same, look no further
                 If BYTE8 = CALLERNAME Then
