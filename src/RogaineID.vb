@@ -43,8 +43,8 @@ Partial Public Class RogaineID
         Dim FILENUMBER As Integer
         If My.Computer.FileSystem.FileExists(PrintFILE) Then
             ' Index 0 is left empty, so the file's first line lands in FileLines(1) and the write
-            ' loop starts at 1. An existing but empty file leaves only index 0, and the assignment
-            ' to FileLines(1) below then fails.
+            ' loop starts at 1. An existing but empty file leaves only index 0, so the array is
+            ' grown to hold FileLines(1) before the assignment below.
             ReDim FileLines(0)
             FileNumber = FreeFile()
             FileOpen(FileNumber, PrintFile, OpenMode.Input)
@@ -56,6 +56,7 @@ Partial Public Class RogaineID
             FileClose(FileNumber)
             ' Only the first line of TagReader_Options.txt is reset; every later line is written
             ' back exactly as it was read.
+            If UBound(FileLines) < 1 Then ReDim Preserve FileLines(1)
             FileLines(1) = "A4" + vbTab + "Portrait" + vbTab + "80" + vbTab + "Lucida Console" + vbTab + "11" + vbTab
             FileNumber = FreeFile()
             FileOpen(FileNumber, PrintFile, OpenMode.Output)
@@ -111,6 +112,7 @@ Partial Public Class RogaineID
                 FileLines(UBound(FileLines)) = HolderString
             End While
             FileClose(FileNumber)
+            If UBound(FileLines) < 7 Then ReDim Preserve FileLines(7)
         Else
             ReDim FileLines(7)
             FileLines(1) = "SCORED FILE" + vbTab + "True" + vbTab + "1" + vbTab + "1" + vbTab + "KeepTags"
@@ -408,7 +410,8 @@ Partial Public Class RogaineID
             Print(FILENUMBER, "MYDOCSPATH = " + MYDOCSPATH + vbCrLf)
             FileClose(FILENUMBER)
 
-        ElseIf Err.Number <> 0 Then
+        End If
+        If Err.Number <> 0 Then
             ADDtoLOG()
         End If
     End Sub
