@@ -10,7 +10,7 @@ Public Class ScreenSize
     Public Sub Me_Sizechanged() Handles Me.SizeChanged
         If FormJustLoaded Then
             ' Runs only after Form_Load has set MyRatio, so height follows width. With SCREENMAG
-            ' 1.5, Width 540 gives Height 0.75 * 540 + 30 = 435.
+            ' 1.5, Width 540 gives Height (300 / 360) * 540 + 30 = 480.
             Height = MyRatio * Width + TitleHeight
         End If
     End Sub
@@ -26,8 +26,8 @@ Public Class ScreenSize
 
         Height = FORMHEIGHT + TitleHeight
         Width = FORMWIDTH
-        ' (300 - 30) / 360 = 0.75.
-        MyRatio = (FORMHEIGHT - TitleHeight) / FORMWIDTH
+        ' 300 / 360, about 0.833.
+        MyRatio = FORMHEIGHT / FORMWIDTH
         ' Must be set before the width is scaled so the resize also reshapes the height.
         FormJustLoaded = True
         Width *= SCREENMAG
