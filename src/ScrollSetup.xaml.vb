@@ -189,6 +189,7 @@ Public Class ScrollSetup
                     SaveScrollSetup() ' save new settings
                 Case vbNo
                 Case vbCancel
+                    Me.Cursor = Input.Cursors.Arrow
                     Exit Sub
             End Select
 
