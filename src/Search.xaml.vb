@@ -141,8 +141,8 @@ Public Class Search
                 BYTE7 = ThisFileName
 
                 ' A file belongs to the tag when its name contains an underscore followed by the
-                ' tag.
-                If InStr(BYTE7, "_" & BYTE6, CompareMethod.Binary) <> 0 Then
+                ' tag, with no further digit straight after it.
+                If TagInFileName(BYTE7, BYTE6) Then
                     If My.Computer.FileSystem.FileExists(PARENTPATH & "\ScoredTags\" & BYTE7) Then
                         ReDim ScoredLines(0)
                         FOUTi = FreeFile()
@@ -196,6 +196,19 @@ Public Class Search
 
 
     End Sub
+
+    ''' <summary>
+    ''' True when "_" and the tag appear in the file name with no digit straight after them.
+    ''' </summary>
+    Private Function TagInFileName(FileName As String, Tag As String) As Boolean
+        Dim Pos As Int32 = InStr(FileName, "_" & Tag, CompareMethod.Binary)
+        Do While Pos <> 0
+            Dim After As Int32 = Pos + Len(Tag)
+            If After >= Len(FileName) OrElse Not Char.IsDigit(FileName, After) Then Return True
+            Pos = InStr(Pos + 1, FileName, "_" & Tag, CompareMethod.Binary)
+        Loop
+        Return False
+    End Function
 
     Private Sub Option1_CheckedChanged(sender As Object, e As EventArgs) Handles Option1.Click
         If ERRORTRAP = True Then On Error Resume Next
@@ -421,6 +434,7 @@ Public Class Search
 
             ' Slot 0 of each result array is empty, so list row 0 is array index 1.
             I = List1.SelectedIndex + 1
+            If I < 1 Then Exit Sub
             CURRENT_LINE = "Team number "
             ThisString = SearchTeam(I)
             ThisString = Right("    " & ThisString, 4)
@@ -510,7 +524,7 @@ Public Class Search
 
                     ' Shows every scored file for the selected tag in full, with a rule line after
                     ' each one.
-                    If InStr(BYTE7, "_" & BYTE6, CompareMethod.Binary) <> 0 Then
+                    If TagInFileName(BYTE7, BYTE6) Then
 
                         If My.Computer.FileSystem.FileExists(PARENTPATH & "\ScoredTags\" & BYTE7) Then
                             ReDim ScoredLines(0)
@@ -547,6 +561,7 @@ Public Class Search
 
             Dim DisplayString As String
 
+            If List1.SelectedItem Is Nothing Then Exit Sub
             DisplayString = List1.SelectedItem.ToString
             ' Rows holding "Added Punches" were added by FindLostPunch. They open the saved text
             ' file of that name instead of searching again.
@@ -579,7 +594,7 @@ Public Class Search
                 ' Builds the same file name that SearchForPunch used: second field, a space, then
                 ' first field.
                 NEWRAWFILE = WHICHTAGFILE & " " & PUNCHTOREAD & " from Tags.txt"
-                PUNCHTOFIND = PUNCHTOREAD
+                PUNCHTOFIND = WHICHTAGFILE
                 Call SearchDataBase()
                 Call SortAndDisplay()
                 Call SHOWDISPLAY()
@@ -1001,7 +1016,7 @@ Public Class Search
 
             If UBound(LostPunch) > 0 Then
 
-                CURRENT_LINE = UCase(Text1.Text) & " Added Punches"
+                CURRENT_LINE = PunchNumber & " Added Punches"
                 Dim testpunch As String
                 ExistingPunch = False
                 ' FindLostPunch runs once per matched punch. This check stops the "Added Punches"
