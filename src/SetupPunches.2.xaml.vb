@@ -373,7 +373,7 @@ Partial Public Class SetupPunches
         ' the same as those in the punch file
 
         TAGTIMER = 0 ' Use for Timer2 to time serial port actions
-        If FormloadTime = WINDOWPICKER Then ' REFERENCE TIME
+        If FormloadTime.ToString = WINDOWPICKER.ToString Then ' REFERENCE TIME
             Label6.Content = " NO EVENT REFERENCE TIME. Run" & vbCrLf &
                 "  EVENT SETUP.. REFERENCE TIME."
             Label6.Background = New SolidColorBrush(Colors.Cyan)
