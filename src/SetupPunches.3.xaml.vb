@@ -227,6 +227,7 @@ DateCalc:
         If UBound(PUNCHORIGINAL) < 10 Then
             Message = " NO ORIGINAL DATA."
             ChangedFile = True
+            Command1.Visibility = Windows.Visibility.Visible
         Else
             ' Each setting is rebuilt in the exact text stored in Punch_Options.txt and compared
             ' as a string. When several differ, Message keeps the last one.
