@@ -32,7 +32,6 @@ Partial Public Class SetupPunches
             CLOCKERRORTEXT = "  Clock can't run."
             If BASICFORM Then
                 MESSAGEACTIVE = True
-                MsgBox("This Punch needs New Event programming from the Program Punches Window. Quitting.")
                 MESSAGE1 = "This Punch needs New Event programming from the Program Punches Window. Quitting."
                 BUTTONS = MsgBoxStyle.Exclamation
                 TITLE = ""
@@ -342,7 +341,7 @@ Partial Public Class SetupPunches
 
         For I = 0 To 15
             ' Courses are labelled with one hex digit, 0 to F.
-            WRITE_LINE = "Course " & Microsoft.VisualBasic.Right(Dec2Hex(I.ToString), 1) & " ="
+            WRITE_LINE = "Course " & Microsoft.VisualBasic.Right(Dec2Hex(I.ToString), 1) & " =" & Text8(I).Text
             PUNCHORIGINAL(I + 5) = WRITE_LINE
             Print(WRITEFILENUMBER, WRITE_LINE & vbCrLf)
         Next
