@@ -51,6 +51,7 @@ Partial Public Class TeamTagNumbers
                            "Do you still wish to open Tags to Teams?", vbYesNo + vbDefaultButton2, "USE EVENTENTRIES.XLS")
             If Reply = vbNo Then
                 Me.Close()
+                Exit Sub
             End If
         ElseIf LOGREAD = "" And Not NAMESOPTIONSEXISTS And Not LiveRegistration Then
             MESSAGEACTIVE = True
@@ -60,6 +61,7 @@ Partial Public Class TeamTagNumbers
                            "Do you still wish to open TAGS to TEAMS?", vbYesNo + vbDefaultButton2, "USE EVENTENTRIES.XLS")
             If Reply = vbNo Then
                 Me.Close()
+                Exit Sub
             End If
         End If
 
