@@ -272,6 +272,7 @@ Partial Public Class TeamTagNumbers
         Dim Foundfirsttime As Integer
         Foundfirsttime = SplitIndex
         ' Only the text before the first comma of the chosen row is used as the replacement.
+        If List3.SelectedIndex < 0 Then Exit Sub
         CatReplacement = List3.Items.Item(List3.SelectedIndex).ToString
         Dim EndPosition2 = InStr(CatReplacement, ",", CompareMethod.Binary)
         If EndPosition2 <> 0 Then CatReplacement = Strings.Left(CatReplacement, EndPosition2 - 1)
@@ -367,7 +368,7 @@ Partial Public Class TeamTagNumbers
             ' A trailing bracket number is read and increased by one. For example "Teams(2).txt"
             ' becomes "Teams(2)", then "Teams(3)". A name without brackets gets "(1)", so
             ' "Teams.txt" becomes "Teams(1)".
-            If Right(ShortName, 1) = ")" Then 'Allows autosave to display correct bracketed number...
+            If Right(ShortName, 1) = ")" And InStr(1, ShortName, "(", CompareMethod.Binary) > 0 Then 'Allows autosave to display correct bracketed number...
                 [BYTE] = ""
                 ShortName = Strings.Left(ShortName, Len(ShortName) - 1) 'Strip off right parenthesis
                 Do
