@@ -667,7 +667,7 @@ Partial Public Class TeamTagNumbers
         ElseIf TagFoundInFile = False And MnuMANUAL.IsChecked = True Then
             'add feature to allow user to create a new Tag number in the Tag number file..
             Dim Message As String = "You have entered an ID code which does not exist in Tagnums.txt" & vbNewLine &
-                "Do you want to create a new Tag " & OldCode & "? " & vbNewLine &
+                "Do you want to create a new Tag " & OldText5 & "? " & vbNewLine &
                 "CAUTION - MAKE SURE THAT THIS TAG PHYSICALLY EXISTS. You are better to place a new Tag in the Reader to create this line." & vbNewLine &
                 vbNewLine &
                 "Click YES to insert the new Tag, or NO revert to the original Tag."
