@@ -218,7 +218,7 @@ Partial Public Class TeamTagNumbers
             Dim ChangedLine As Boolean
             Dim Testtag, TagOnLine1, TagOnLine2 As String
             'LOOK FOR MISSING OR CHANGED LINES ONLY
-            For J = 4 To UBound(ORIGTAGFILE) - 2 'the last line will be "END:"
+            For J = 4 To UBound(ORIGTAGFILE) - 1 'the last line will be "END:"
                 TagOnLine2 = ORIGTAGFILE(J)
                 Testtag = Right(Strings.Left(TagOnLine2, 5), 4)
                 CountRecurrences = 0
@@ -316,6 +316,7 @@ Partial Public Class TeamTagNumbers
         If Not TagChangeError Then
             ' Makes the current lines the new baseline, so later Check4Changes calls compare
             ' against this state, not the file as it was first opened.
+            ReDim Preserve ORIGTAGFILE(UBound(TAGGFILE))
             For I = 1 To UBound(ORIGTAGFILE)
                 ORIGTAGFILE(I) = TAGGFILE(I)
             Next
@@ -335,7 +336,7 @@ Partial Public Class TeamTagNumbers
                 ' Only a permanent line that begins with the same first five characters counts as
                 ' a match.
                 B = InStr(1, PermTagList(J), TagPart)
-                If B = 1 Then  'FOUND IT
+                If B = 1 And Trim(TagPart) <> "" Then  'FOUND IT
                     CheckLine = TAGGFILE(I) : CheckLine = StripTrailingTabs(CheckLine)
                     CheckName = ""
                     ' The label is everything after the first six characters. A shorter line is
@@ -362,9 +363,9 @@ Partial Public Class TeamTagNumbers
         Dim Message1, Message2 As String
         Message1 = ""
         If UBound(PermTagErrors) > 0 Then
-            A = UBound(PermTagErrors) - 1
+            A = UBound(PermTagErrors)
             ' Starts at 0 so the header row is printed above the entries.
-            For B = 0 To A + 1
+            For B = 0 To A
                 Message1 = Message1 & PermTagErrors(B) & vbCrLf
             Next
         End If
