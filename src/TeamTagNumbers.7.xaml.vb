@@ -20,7 +20,7 @@ Partial Public Class TeamTagNumbers
         If My.Computer.FileSystem.FileExists(PARENTPATH & "\NamesOptions.txt") Then FILEOPENED = True
         If FILEOPENED Then FileOpen(READFILENUMBER, PARENTPATH & "\NamesOptions.txt", OpenMode.Input)
         KILLNOFILEMESSAGE = False
-        ReDim FileList1(0)
+        If NamesOptionsCalled = False Then ReDim FileList1(0)
         ReDim NEWNUMS(0)
         Line1 = " 0"
         Line2 = " 1"
