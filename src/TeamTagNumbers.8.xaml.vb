@@ -73,7 +73,7 @@ Partial Public Class TeamTagNumbers
             ' still lines up with STACKCOLUMN1(I).
             ReDim STACKCOLUMN2(UBound(FileList1))
             For N = 1 To UBound(FileList1)
-                STACKCOLUMN2(UBound(STACKCOLUMN2)) = ""
+                STACKCOLUMN2(N) = ""
             Next N
         End If
 
@@ -150,13 +150,13 @@ Partial Public Class TeamTagNumbers
 
         Do
             ' Leading rows are skipped until a number starts with a digit and is not "0". If none
-            ' does, this stops at the last row.
+            ' does, no row is processed.
             If IsCharNumber(Microsoft.VisualBasic.Left(STACKCOLUMN1(I), 1)) And STACKCOLUMN1(I) <> "0" Then Exit Do
-            If I = UBound(STACKCOLUMN1) Then Exit Do
+            If I >= UBound(STACKCOLUMN1) Then I = I + 1 : Exit Do
             I = I + 1
         Loop
         '
-        Do
+        Do While I <= UBound(STACKCOLUMN1)
             ' Rows merge only when they sit next to each other with the same number. The same
             ' number seen again after a different one starts a new entry.
             If STACKCOLUMN1(I) <> HOLD1 Then
@@ -180,7 +180,7 @@ Partial Public Class TeamTagNumbers
 
                 If NEWCATS(UBound(NEWCATS)) = "" Then
                     NEWCATS(UBound(NEWCATS)) = COLUMN4(I)
-                ElseIf COLUMN4(I) <> "" And InStr(1, NEWCATS(UBound(NEWCATS)) & ",", COLUMN4(I) & ",", vbTextCompare) = 0 Then
+                ElseIf COLUMN4(I) <> "" And InStr(1, "," & NEWCATS(UBound(NEWCATS)) & ",", "," & COLUMN4(I) & ",", vbTextCompare) = 0 Then
                     NEWCATS(UBound(NEWCATS)) = NEWCATS(UBound(NEWCATS)) & "," & COLUMN4(I)
                 End If
 
@@ -370,7 +370,7 @@ Partial Public Class TeamTagNumbers
                         ' Only a match past position 1 counts, so the entry at the start of its
                         ' own compound line is kept. E.g. line "MV,M,V" and team "MV,M" gives
                         ' "MV,M,V,", where "M," is found at 4, so the team keeps just "MV".
-                        If InStr(1, COMPOUNDCAT, TempList(L) & ",", vbTextCompare) > 1 Then
+                        If COMPOUNDCAT <> HOLD1 & "," And InStr(1, COMPOUNDCAT, TempList(L) & ",", vbTextCompare) > 1 Then
                             TempList(L) = "" 'removes a shorter form if a longer version is also in array
                         End If
                     Next L
