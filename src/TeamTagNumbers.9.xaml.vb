@@ -249,7 +249,7 @@ NextLine:
         DesiredText = ""
         ' NamesCount is not reset here, so it keeps the first pass's count unless the names are
         ' parsed again below.
-        ReDim PersonsNames(0)
+        If DoneIt = False Then ReDim PersonsNames(0)
         For i = 1 To UBound(NEWNUMS)
             If NEWNUMS(i) = Text6.Text Then
                 ' With Text6New set, no row is written. The method only moves on to the next tag
@@ -381,7 +381,7 @@ NewTag:
             NewText6 = ""
             If i < UBound(NEWNUMS) Then NewText6 = NEWNUMS(i + 1)
             ShowText6 = True
-        ElseIf Not NamesCount = 0 And (MnuONETagPerTeam.IsChecked And TagsCount >= 1) Then
+        ElseIf MnuONETagPerTeam.IsChecked And TagsCount >= 1 Then
             NewText6 = ""
             If i < UBound(NEWNUMS) Then NewText6 = NEWNUMS(i + 1)
             ShowText6 = True
