@@ -204,6 +204,7 @@ Partial Public Class TeamTagNumbers
 
         ' Data lines start at index 4, and the last entry is the end marker, so the search skips
         ' it.
+        TagFoundInFile = False
         For StartLine = 4 To UBound(TAGGFILE) - 1
             vLine = TAGGFILE(StartLine)
             ' Characters 2 to 5 are the tag code after the leading space, e.g. " 0123<tab>12"
@@ -226,11 +227,11 @@ Partial Public Class TeamTagNumbers
             CheckEndLine = True
 
 
-            If Not TagFromReader And Not CheckEndLine Then LoadTagLine = False
+            If Not TagFromReader And Not TagFoundInFile Then LoadTagLine = False
 
 
             If LiveRegistration And LoadTagLine Then
-                If CheckEndLine Then
+                If TagFoundInFile Then
                     FitNamesToTeam()
                 Else
                     LastTagRead = OldText5
@@ -338,7 +339,7 @@ Partial Public Class TeamTagNumbers
             ' A tag not found in PermTags keeps its list position as its rank.
             FIRSTRANK = IndexInList
             SECONDRANK = 0
-            If UBound(PermTags) < 4 Then Exit Sub
+            If UBound(PermTags) < 4 Then GoTo 10
 
             For First = 4 To UBound(PermTags) - 1
                 CURRENT_LINE = PermTags(First)
