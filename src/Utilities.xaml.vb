@@ -143,9 +143,10 @@ Partial Public Class ReadTags
         ReDim DISPLAYLINES(0)
         Do
             TAGSeditStart = InStr(1, courselistcombined, ",")           'courselistcombined is a comma delimited list of tagstrings, in course order plus chainloop strings
-            ' Stops when no comma is left, or when an entry is empty (comma at position 1). Any
-            ' courses after an empty entry are not reported.
-            If TAGSeditStart < 2 Then Exit Do
+            ' Stops when no comma is left. An empty entry (comma at position 1) is skipped and the
+            ' courses after it are still reported.
+            If TAGSeditStart = 0 Then Exit Do
+            If TAGSeditStart = 1 Then courselistcombined = Right(courselistcombined, Len(courselistcombined) - 1) : Continue Do
             TAGSOledit = Strings.Left(courselistcombined, TAGSeditStart - 1)                        'courselistcombined can have null entries
             TAGORTEAM = "(" & TAGSOledit & ")"
             ' Removes the entry just read together with its comma.
