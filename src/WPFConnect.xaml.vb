@@ -96,17 +96,19 @@ Public Class Connect
 
         Me.Height = Form1Height + TitleHeight
         Me.Width = Form1Width
-        ' Height is kept at MyRatio times width plus the title bar. MyRatio = (410 - 30) / 580 =
-        ' 0.655, so a width of 580 gives 0.655 * 580 + 30 = 410.
-        MyRatio = (Form1Height - TitleHeight) / Form1Width    ' ratio  should be 1/1.414
+        ' Height is kept at MyRatio times width plus the title bar. MyRatio = 410 / 580 =
+        ' 0.707, so a width of 580 gives 0.707 * 580 + 30 = 440.
+        MyRatio = Form1Height / Form1Width    ' ratio  should be 1/1.414
         ' On the first load FormJustLoaded is still False, so this call changes nothing. When
         ' MnuCancelLink_Click re-runs Form_Load, the flag is already True and the height is
         ' recomputed.
         Me_Sizechanged()
 
         ' The previous messages are saved here and restored in Form_Unload.
-        WINDOWMESSAGEhold = WINDOWMESSAGE
-        MAINMESSAGEhold = MAINMESSAGE
+        If Not FormJustLoaded Then
+            WINDOWMESSAGEhold = WINDOWMESSAGE
+            MAINMESSAGEhold = MAINMESSAGE
+        End If
         WINDOWMESSAGE = "Connect."
 
         Timer1 = New System.Windows.Threading.DispatcherTimer
@@ -271,7 +273,12 @@ Public Class Connect
             MESSAGEACTIVE = True
             Reply = MsgBox("You have made changes. Do you want to SAVE before exiting ?", MsgBoxStyle.YesNoCancel, "* COLUMNS CHANGED ****")
             ' MsgBox returns 6 for Yes, 2 for Cancel and 7 for No.
-            If Reply = 6 Then     'YES
+            If Reply = 6 And ReadFile = "" Then
+                MESSAGEACTIVE = True
+                MsgBox("Can't save anything until you choose a spreadsheet text file from the FILE Menu.")
+                RogaineID.QuitButton = False
+                Exit Sub
+            ElseIf Reply = 6 Then     'YES
                 SaveNamesOptions()
                 MESSAGEACTIVE = True
                 MsgBox("Saved.")
@@ -315,6 +322,10 @@ Public Class Connect
     End Sub
 
 
+    Private Sub Form_ClosingHandler(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        ExitCheck()
+        If Not RogaineID.QuitButton Then e.Cancel = True
+    End Sub
     Private Sub Form_UnloadHandler(sender As Object, e As EventArgs) Handles Me.Closed
         Form_Unload()
     End Sub
@@ -983,7 +994,7 @@ Public Class Connect
                     Label11.Content = "0"
 
                 ElseIf Label11.Content.ToString = "1" Then   'if second part of names is 1 when it should be 0
-                    If Names2 <> "0" Then Label11.Content = Names2   'restore it unless name column = 0
+                    If Names2 <> "0" AndAlso Names2 <> "" Then Label11.Content = Names2   'restore it unless name column = 0
                 End If
                 Changed = True
             Else
@@ -1307,8 +1318,8 @@ Public Class Connect
                     NameDataFileLine = Microsoft.VisualBasic.Right(TempString, Len(TempString) - BackSlashPosition)
 
                     TryCopyTo = PARENTPATH & "\TeamData\" & NameDataFileLine
-                    ' ReadFile keeps the saved path until another spreadsheet is chosen from the
-                    ' FILE menu.
+                    ' ReadFile keeps the saved path unless only the TeamData copy is found, or until
+                    ' another spreadsheet is chosen from the FILE menu.
                     ReadFile = FileList1(5)    'this file name changes only when we read from  text file again.
                     MnuShowPath.IsEnabled = True
                     MnuCancelLink.IsEnabled = True
@@ -1328,6 +1339,7 @@ Public Class Connect
                                 Reply = MsgBox("File found in " & PARENTPATH & "\TeamData\" & vbCrLf & "but not in original " & ReadFile & "," _
                                     , MsgBoxStyle.Information, "FILE FOUND but not in original PATH.")
                                 TempReadFile = TryCopyTo
+                                ReadFile = TryCopyTo
                                 ReadTeamData()      'This updates the NamesOptions.txt internal path with the new TEAMDATA directory path if we change PATH.
                                 'This reads file codes, and copies it if it does not exist, leaving ReadFile with actual file used.
                                 FillLabels()
