@@ -336,6 +336,8 @@ Partial Public Class SetupPunches
         CourseInt = Val(Text8(Index).Text) 'summary variable integer  array
         Upperlimit = UBound(CourseNames) ' scalar integer
         Dim UpperStr As String = Upperlimit.ToString
+        ' While typing, a lone "1" waits for its second digit when there are courses from 10 up.
+        If DoubleClickedCourse = "" And NeedCourse = "1" And Upperlimit >= 10 Then Exit Sub
         If DoubleClickedCourse = "none" Then CourseInt = 0
         ' Valid courses run from 2 to the top index of CourseNames; if that bound is 9, then 2 to
         ' 9 pass. Val reads leading digits, so "3x" becomes 3 and letters alone give 0. "Close"
