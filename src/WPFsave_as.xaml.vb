@@ -231,8 +231,10 @@ Class Save_As
                 Combo1.Items.Insert(0, EVENTNAME) 'Push EventName into Combobox as first item 
                 ' Also added to ExistingList, because LoadList1 clears the combo and rebuilds it
                 ' from this array.
-                ReDim Preserve ExistingList(UBound(ExistingList) + 1)
-                ExistingList(UBound(ExistingList)) = EVENTNAME
+                If EVENTNAME <> "" Then
+                    ReDim Preserve ExistingList(UBound(ExistingList) + 1)
+                    ExistingList(UBound(ExistingList)) = EVENTNAME
+                End If
             Else
                 Combo1.Items.Insert(0, "")
             End If
@@ -407,6 +409,7 @@ Class Save_As
         ComboText = Combo1.Text : If ComboText = "" Then Exit Sub
 
         ArchiveFile = ComboText
+        FileSaved = True
         Me.Cursor = Input.Cursors.Wait
         SaveArchive()
         If FileSaved Then MESSAGEACTIVE = True : Reply = MsgBox(EVENTNAME & " Saved.", vbOKOnly, "ARCHIVE")
@@ -416,9 +419,10 @@ Class Save_As
     Private Sub SaveArchive()
         If ERRORTRAP Then On Error Resume Next
         Dim BYTEA As String, Byte2 As String, BYTEB As Integer, BYTEC As String, FolderName As String
-        Dim BYTEE As Integer, BYTEA64 As Long
+        Dim BYTEE As Integer, BYTEA64 As Long, PrevName As String
 
         If DISPLAYOBJECT IsNot Nothing Then DISPLAYOBJECT.SaveDisplaySettings()
+        PrevName = EVENTNAME
         EVENTNAME = ArchiveFile
         Combo1.Text = EVENTNAME
         ReDim SaveList(0)
@@ -432,6 +436,7 @@ Class Save_As
             If Reply = vbNo Then
                 ' Initialise checks FileSaved = False to restore the previous event name.
                 FileSaved = False
+                EVENTNAME = PrevName
                 Me.Cursor = Input.Cursors.Arrow
                 Exit Sub
             End If
@@ -615,11 +620,8 @@ Class Save_As
             Label2.Content = " Deleting files ..." : Label1.Visibility = Windows.Visibility.Visible : Label2.Visibility = Windows.Visibility.Visible
         End If
         Me.Cursor = Input.Cursors.Wait : RogaineID.DoEvents()
-        DeleteEvent()
-        EVENTNAME = ComboText
         LoadFile = ArchivePath
         LoadFlag = ArchiveFound
-        Label2.Content = " Reconstructing files ..."
         ReDim SaveList(0)
         If LoadFlag Then
             FileNumber = FreeFile()
@@ -639,6 +641,9 @@ Class Save_As
             Me.Cursor = Input.Cursors.Arrow
             Exit Sub
         End If
+        DeleteEvent()
+        EVENTNAME = ComboText
+        Label2.Content = " Reconstructing files ..."
         ' Index 1 is the first line read. SaveArchive always writes "@@CurDir@@" there, so the
         ' loop expects a folder marker first.
         LoadStart = 1
@@ -859,7 +864,7 @@ Class Save_As
                 J = InStr(1, TempSaveList, "(", vbBinaryCompare)
                 If J = 0 Then Exit Do
                 FirstChar = Microsoft.VisualBasic.Left(TempSaveList, J)
-                If InStr(1, ThisEntry, FirstChar) <> 0 Then
+                If InStr(1, ThisEntry, FirstChar) = 1 Then
                     If Microsoft.VisualBasic.Right(ThisEntry, 1) = "(" Then
                         ThisEntry = Microsoft.VisualBasic.Left(ThisEntry, Len(ThisEntry) - 1)
                         ThisEntry = ThisEntry & "(none)"
