@@ -56,9 +56,9 @@ Partial Public Class HelpMaster
         Dim FormHeight As Double = 300
         Height = FormHeight + TitleHeight
         Width = FormWidth
-        ' With a 360 by 300 window and a 30 title height this is 270/360 = 0.75, so a width of 400
-        ' gives a height of 0.75 * 400 + 30 = 330.
-        MyRatio = (FormHeight - TitleHeight) / FormWidth
+        ' With a 360 by 300 window and a 30 title height this is 300/360, so a width of 360
+        ' gives a height of 300 + 30 = 330.
+        MyRatio = FormHeight / FormWidth
 
         'Add chapter titles here for content of choices index
         ReDim Chapters(0)
