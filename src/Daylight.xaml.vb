@@ -407,10 +407,9 @@ Public Class Daylight
         NewHeight = 572 ' should give sensible Form features
         Height = NewHeight + TitleHeight
         Width = NewWidth
-        ' With NewHeight 572 and TitleHeight 30 the ratio is 542/558, about 0.971. At width 558
-        ' this gives a height of 542 + 30 = 572. With SCREENMAG 1.5 the width becomes 837 and the
-        ' height about 843.
-        MyRatio = (NewHeight - TitleHeight) / NewWidth ' Height to width ratio- - This is the trick to fixed ratio resizing
+        ' With NewHeight 572 the ratio is 572/558, about 1.025. At width 558 this gives a height
+        ' of 572 + 30 = 602. With SCREENMAG 1.5 the width becomes 837 and the height about 888.
+        MyRatio = NewHeight / NewWidth ' Height to width ratio- - This is the trick to fixed ratio resizing
         'LOAD THE LABELS
         Me.Label1.Content = "Enter the date and time at which the daylight saving change takes place." & vbCrLf &
                               "This is typically 2 or 3 am on a Sunday morning."
