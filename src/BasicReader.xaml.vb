@@ -603,11 +603,11 @@ Public Class BasicReader
                         Loop
                         FileClose(READFILENUMBER)
                         LastNum = "Null"
-                        countA = CInt(0)
-                        ONETAGSBOTH = CInt(0)
-                        countB = CInt(0)
-                        TWOTAGSBOTH = CInt(0)
-                        PeopleNumber = CInt(0)
+                        countA = 0
+                        ONETAGSBOTH = 0
+                        countB = 0
+                        TWOTAGSBOTH = 0
+                        PeopleNumber = 0
                         NumTagsPP = 0
                         ONETAG = 0
                         TWOTAGS = 0
@@ -781,8 +781,8 @@ Public Class BasicReader
 
                     ' DEFAULT VALUES:
 
-                    Label25.Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(0), CByte(0), CByte(0)))
-                    Label25.Foreground = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(255)))
+                    Label25.Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(0, 0, 0))
+                    Label25.Foreground = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 255))
                     RogaineID.DoEvents()
                     ' These calls run in this fixed order, each followed by DoEvents.
                     ShowTeamTagNumbers()
@@ -809,8 +809,8 @@ Public Class BasicReader
                     Print(FILENUMBER, STRING2 & vbNewLine)
                     FileClose(FILENUMBER)
                     WarningToggle = False
-                    Label25.Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(0), CByte(0)))
-                    Label25.Foreground = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(255)))
+                    Label25.Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 0, 0))
+                    Label25.Foreground = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 255))
                     Label25.Content = "After reading Tags, Double-click a COURSE to print its RESULT_S."
                     SPLASH(2000, "Defsound", "FINISHED")
                     SUBMESSAGE = "BasicReader.Label17_Click"
@@ -1277,9 +1277,9 @@ Public Class BasicReader
         CourseCollection(I).MyLabels(0).Content = LocalBytes(0)
         CourseCollection(I).MyLabels(1).Content = " " & LocalBytes(1)
         CourseCollection(I).MyLabels(2).Content = " " & LocalBytes(2)
-        CourseCollection(I).MyLabels(0).BackGround = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
-        CourseCollection(I).MyLabels(1).BackGround = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
-        CourseCollection(I).MyLabels(2).BackGround = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+        CourseCollection(I).MyLabels(0).BackGround = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
+        CourseCollection(I).MyLabels(1).BackGround = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
+        CourseCollection(I).MyLabels(2).BackGround = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
         ' Only box 0 is flagged here. LoadArrays flags all three boxes for the rows it shows.
         CourseCollection(I).MyLabels(0).Seen = True ' turns them on when first seen.
         ' The highest course loaded so far. LoadArrays uses it as the row count.
@@ -1506,7 +1506,7 @@ Public Class BasicReader
         CourseToPrint = (StripLeadingSpaces(CourseToPrint))
         Label24.Content = ("Printing " & CourseToPrint)
         Label24.Visibility = System.Windows.Visibility.Visible
-        Label24.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(128)))
+        Label24.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 128))
         RogaineID.DoEvents()
         ' PRINTDEBUG, which DON'T Print sets, is cleared for these two prints and restored after
         ' the second one.
@@ -1526,7 +1526,7 @@ Public Class BasicReader
         Label24.Content = ("")
         Label24.Visibility = System.Windows.Visibility.Hidden
 
-        Label24.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+        Label24.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
 
         PRINTDEBUG = DebugStatus
         RESULT_S.Hide()
@@ -1539,19 +1539,19 @@ Public Class BasicReader
         ' green-yellow.
         Select Case PrintingLabel
             Case "Label3"
-                Label3_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+                Label3_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
             Case "Label4"
-                Label4_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+                Label4_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
             Case "Label5"
-                Label5_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+                Label5_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
             Case "Label6"
-                Label6_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+                Label6_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
             Case "Label7"
-                Label7_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+                Label7_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
             Case "Label8"
-                Label8_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+                Label8_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
             Case "Label9"
-                Label9_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+                Label9_0.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
         End Select
         RogaineID.DoEvents()
         SUBMESSAGE = "BasicReader.PrintIt"
@@ -1648,15 +1648,15 @@ Public Class BasicReader
             ' On every second tick, i.e. every 200 ms, Label25 swaps between red with black text
             ' and black with white text.
             If (TenthsOfSeconds Mod 2) = 0 Then
-                MYBRUSH = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(0), CByte(0)))
+                MYBRUSH = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 0, 0))
                 ' Each New SolidColorBrush is a separate object, so the colours are compared
                 ' through their text.
                 If Label25.Background.ToString = MYBRUSH.ToString Then
-                    Label25.Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(0), CByte(0), CByte(0)))
-                    Label25.Foreground = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(255)))
+                    Label25.Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(0, 0, 0))
+                    Label25.Foreground = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 255))
                 Else
-                    Label25.Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(0), CByte(0)))
-                    Label25.Foreground = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(0), CByte(0), CByte(0)))
+                    Label25.Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 0, 0))
+                    Label25.Foreground = New SolidColorBrush(System.Windows.Media.Color.FromRgb(0, 0, 0))
                 End If
             End If
         End If
@@ -1725,19 +1725,19 @@ Public Class BasicReader
         If InStr(1, CourseFromReadTags, "chain", vbTextCompare) <> 0 Then Exit Sub
         If InStr(1, CourseFromReadTags, "either", vbTextCompare) <> 0 Then Exit Sub
         If Label3(0).Content.ToString = TargetLabel Then
-            Label3(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(0)))
+            Label3(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 0))
         ElseIf Label4(0).Content.ToString = TargetLabel Then
-            Label4(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(0)))
+            Label4(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 0))
         ElseIf Label5(0).Content.ToString = TargetLabel Then
-            Label5(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(0)))
+            Label5(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 0))
         ElseIf Label6(0).Content.ToString = TargetLabel Then
-            Label6(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(0)))
+            Label6(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 0))
         ElseIf Label7(0).Content.ToString = TargetLabel Then
-            Label7(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(0)))
+            Label7(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 0))
         ElseIf Label8(0).Content.ToString = TargetLabel Then
-            Label8(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(0)))
+            Label8(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 0))
         ElseIf Label9(0).Content.ToString = TargetLabel Then
-            Label9(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(0)))
+            Label9(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 0))
         End If
 
         SUBMESSAGE = "BasicReader.HighLightCourse"
@@ -1746,13 +1746,13 @@ Public Class BasicReader
     Public Sub LowLightCourse()
         If ERRORTRAP Then On Error Resume Next
 
-        Label3(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
-        Label4(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
-        Label5(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
-        Label6(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
-        Label7(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
-        Label8(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
-        Label9(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+        Label3(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
+        Label4(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
+        Label5(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
+        Label6(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
+        Label7(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
+        Label8(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
+        Label9(0).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
         SUBMESSAGE = "BasicReader.LowLightCourse"
         If Err.Number Then ADDtoLOG()
     End Sub
@@ -1964,7 +1964,7 @@ Public Class BasicReader
         If ColourLabel3 = False Then Overtime = "0"
 
         'Now figure out the colourings of the start time.
-        LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+        LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
 
         ColourLabel3 = False
         If IsDate(LabelName(1).Content) Then
@@ -1974,22 +1974,22 @@ Public Class BasicReader
             TheSeconds = DateDiff("s", CurrentTime, CDate(LabelName(1).Content))
             If TheSeconds >= 0 And TheSeconds < (15 * 60) Then ' flash yellow in the 15 minutes before the start.
                 If EvenOrOdd = True Then
-                    LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(0)))
+                    LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 255, 0))
                 Else
-                    LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+                    LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
                 End If
             End If
             ' This runs after the flashing test, so at exactly zero the start shows green rather
             ' than yellow. ColourLabel3 now records that the course has started.
             If TheSeconds <= 0 Then
-                LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(0), CByte(192), CByte(0)))
+                LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(0, 192, 0))
                 ColourLabel3 = True ' the course has started - GREEN
             End If
 
         End If
 
         'now the finish time
-        LabelName(2).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+        LabelName(2).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
         If IsDate(LabelName(2).Content) Then
             TheSeconds = DateDiff("s", CDate(LabelName(2).Content), CurrentTime) ' positive if currenttime is > then finishing time.
 
@@ -1998,16 +1998,16 @@ Public Class BasicReader
             ' the finish, and from 1800 both times return to the plain colour. Val of a non-number
             ' gives 0, which means no red period.
             If TheSeconds >= 0 And TheSeconds < (CLng(Val(Overtime)) * 60) Then 'RED at FINISH time and OFF when the overtime runs out
-                LabelName(2).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(255), CByte(0), CByte(0)))
-                LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+                LabelName(2).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 0, 0))
+                LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
             End If
             ' Between start and finish both labels are green. If the start was not a date,
             ' ColourLabel3 stays False and the finish stays plain.
             If TheSeconds < 0 And ColourLabel3 Then
-                LabelName(2).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(0), CByte(192), CByte(0)))
+                LabelName(2).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(0, 192, 0))
             End If
             If TheSeconds >= 0 Then
-                LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+                LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
             End If
 
 
@@ -2015,8 +2015,8 @@ Public Class BasicReader
         End If
         ' Chain courses are always shown plain, whatever the times.
         If InStr(1, LabelName(0).Content.ToString, "chain", vbTextCompare) Then
-            LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
-            LabelName(2).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(192), CByte(192), CByte(160)))
+            LabelName(1).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
+            LabelName(2).Background = New SolidColorBrush(System.Windows.Media.Color.FromRgb(192, 192, 160))
         End If
         SUBMESSAGE = "BasicReader.ColourLabels"
         If Err.Number Then ADDtoLOG()

@@ -540,8 +540,8 @@ Partial Public Class ReadTags
 
         Label1.Height = 38
         Label1.Text = "Synchronised - Insert Tag"
-        Label1.Background = New SolidColorBrush(Color.FromRgb(CType(0, Byte), CType(255, Byte), CType(0, Byte)))
-        Label1.Foreground = New SolidColorBrush(Color.FromRgb(CType(0, Byte), CType(0, Byte), CType(0, Byte)))
+        Label1.Background = New SolidColorBrush(Color.FromRgb(0, 255, 0))
+        Label1.Foreground = New SolidColorBrush(Color.FromRgb(0, 0, 0))
 
 
         PARENTPATH = PathName

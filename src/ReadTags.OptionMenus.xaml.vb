@@ -297,9 +297,9 @@ Partial Public Class ReadTags
         If Text6.Visibility = Visibility.Visible Then
             ' when dealing with manual scores, flash a green background.
             If TAGTIMER Mod 2 = 0 Then
-                Text6.Background = New SolidColorBrush(Color.FromRgb(CByte(192), CByte(255), CByte(192)))
+                Text6.Background = New SolidColorBrush(Color.FromRgb(192, 255, 192))
             Else
-                Text6.Background = New SolidColorBrush(Color.FromRgb(CByte(255), CByte(255), CByte(255)))
+                Text6.Background = New SolidColorBrush(Color.FromRgb(255, 255, 255))
             End If
         End If
 

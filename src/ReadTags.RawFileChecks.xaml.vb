@@ -53,7 +53,7 @@ Partial Public Class ReadTags
                 ' Team number is the text before the first underscore, or empty if there is none.
                 TAGTEAMNUMBER = Strings.Left(CONDENSED, Colon - 1)
             End If
-            Colon = CInt(Val(InStrRev(CONDENSED, "_")))
+            Colon = InStrRev(CONDENSED, "_")
             ' Keeps Len - Colon - 1 characters from the right, skipping the space that follows the
             ' underscores in a raw file name such as "42_____ ABCD".
             TAGIDALPHA = Right(CONDENSED, Len(CONDENSED) - Colon - 1)

@@ -22,7 +22,7 @@ Partial Public Class RogaineID
             Timer1.Stop()                           'a search was cancelled or was never running
             If MyPort.IsOpen = False Then
                 TextBox1.Text = "NONE"
-                TextBox1.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(255)))
+                TextBox1.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(255, 255, 255))
                 Label1.Text = "Connect to READER"
             Else
                 ' RESTARTFORM is cleared after the call so ReturnFromUnstick runs once per
@@ -151,7 +151,7 @@ Partial Public Class RogaineID
             '                                               TRY TO OPEN COMPORT AND GET A NAL
             TextBox1.Text = "COM" + Trim$(PortSequence / 2)
             BYTE9 = TextBox1.Text
-            TextBox1.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(255)))
+            TextBox1.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(255, 255, 255))
             MyPort.Close()                                      'close current port
             MyPort.PortName = BYTE9                             'assign new port name
             DoEvents()                                          'let window display catch up
@@ -228,7 +228,7 @@ Partial Public Class RogaineID
             Timer1.Interval = TimeSpan.FromMilliseconds(50)                     'check for a connected port every 0.05 sec
         Else
             If BAUD Then                                            'THIS IS A SAVED COMPORT
-                TextBox1.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(255)))
+                TextBox1.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(255, 255, 255))
                 TextBox1.Text = MyPort.PortName
             End If
             ' The timer is stopped while probing so no tick moves to another port during the 200
@@ -299,7 +299,7 @@ Partial Public Class RogaineID
         ' open.
         PortIndex = 0
         TextBox1.Text = PortName
-        TextBox1.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(CByte(255), CByte(255), CByte(255)))
+        TextBox1.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(255, 255, 255))
         MyPort.WriteTimeout = 500                        'accomodate rs-232 wait
         MyPort.ReadTimeout = 500
         ' PORT is the number after the first three characters of the name, so "COM12" gives 12.
@@ -340,7 +340,7 @@ Partial Public Class RogaineID
         If ERRORTRAP Then On Error Resume Next
         Dim BUFFEND As Integer                                  'remember old buffend before adding new data
         Dim LLL As Integer
-        Label1.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(CByte(0), CByte(255), CByte(255)))
+        Label1.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(0, 255, 255))
         BYTE8 = MyPort.PortName
         Label1.Text = BYTE8
         '      check for ID reports, moved o first label1 9Sept2015)
@@ -390,7 +390,7 @@ Partial Public Class RogaineID
             STRIP_PUNCH_STATUS()                            'clears PUNCH_PROGRESS.txt
             STRIP_TAG_FILE()                                'mark old-subsequent-punches so current data wont get trashed
             Command7.Content = "Finished"
-            Command7.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(CByte(0), CByte(0), CByte(255)))
+            Command7.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(0, 0, 255))
             MESSAGEACTIVE = True
             MsgBox("Event cleared.")
             Me.Cursor = System.Windows.Input.Cursors.Arrow
@@ -403,7 +403,7 @@ Partial Public Class RogaineID
             UIChange(3)
             ' Command7 served as the progress button above and gets its normal caption back here.
             Command7.Content = "Reset TUTORIAL"
-            Command7.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(CByte(128), CByte(255), CByte(128)))
+            Command7.Background = New SolidColorBrush(Windows.Media.Color.FromRgb(128, 255, 128))
             'this reuses the change name button so need to restore it
             If TuTorial = False Then Command7.Visibility = Visibility.Hidden
         End If          'quitbutton
