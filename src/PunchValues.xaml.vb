@@ -651,10 +651,7 @@ Class PunchValues
                 PunchFile(t) = PunchFile(t + 1) ' Pull the rest of the punches down
             Next
             ReDim Preserve PunchFile(UBound(PunchFile) - 1) ' Get rid of last one
-            ReDim OrigPunchFile(UBound(PunchFile)) ' The delete is saved straight to disk
-            For t = 1 To UBound(PunchFile)
-                OrigPunchFile(t) = PunchFile(t)
-            Next
+            CopyPunchFileToOrig() ' The delete is saved straight to disk
             RemoveBlankLines()
             WritePunchFile() ' Save file
             ExtendPunchFile() ' Add one spare line for a new punch entry
@@ -957,10 +954,7 @@ Class PunchValues
             ReDim Preserve PunchFile(UBound(PunchFile) - 1) ' Get rid of last one
             ' The delete is saved straight to disk together with any other unsaved edits, and the
             ' reload resets OrigPunchFile.
-            ReDim OrigPunchFile(UBound(PunchFile)) ' Else the change check in the save reverts the delete
-            For t = 1 To UBound(PunchFile)
-                OrigPunchFile(t) = PunchFile(t)
-            Next
+            CopyPunchFileToOrig() ' Else the change check in the save reverts the delete
             WritePunchFile() ' Save file
             LoadPunchFile() ' Re-read file from disc in original sequence.
             ExtendPunchFile() ' Add one spare line for a new punch entry
@@ -1168,10 +1162,7 @@ Class PunchValues
         If Not PunchChangeError Then
             ' Skipped after a revert in Check4Changes. WritePunchFile refreshes OrigPunchFile
             ' either way.
-            ReDim OrigPunchFile(UBound(PunchFile))
-            For s As Integer = 1 To UBound(PunchFile)
-                OrigPunchFile(s) = PunchFile(s)
-            Next
+            CopyPunchFileToOrig()
         End If
         WritePunchFile() ' Save file
         Display.CallingForm = Me
@@ -1453,6 +1444,12 @@ Class PunchValues
         SUBMESSAGE = "PunchValues.LoadPunchFile"
         If Err.Number <> 0 Then ADDtoLOG()
 
+    End Sub
+    Private Sub CopyPunchFileToOrig()
+        ReDim OrigPunchFile(UBound(PunchFile))
+        For s As Integer = 1 To UBound(PunchFile)
+            OrigPunchFile(s) = PunchFile(s)
+        Next
     End Sub
     Private Sub WritePunchFile()
         If ERRORTRAP Then On Error Resume Next
