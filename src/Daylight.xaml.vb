@@ -337,8 +337,9 @@ Public Class Daylight
     Private Sub MnuEVENTINFO_Click(sender As Object, e As EventArgs) Handles MnuEVENTINFO.Click
         ' Displays context information
         If ERRORTRAP Then On Error Resume Next
-        ' All four values must parse as dates, otherwise only the missing-files message is shown.
-        If IsDate(EARLIESTPUNCH) And IsDate(FINALFINISHTIME) And IsDate(SUGGESTEDDATE) And IsDate(CHANGEDATE) Then
+        ' All four values must parse as dates, otherwise only the missing-files message is shown. With no
+        ' saved change date, that date and the suggestion (then perhaps "No date suggested.") may be left out.
+        If IsDate(EARLIESTPUNCH) And IsDate(FINALFINISHTIME) And ((IsDate(SUGGESTEDDATE) And IsDate(CHANGEDATE)) Or CHANGEDATE = "") Then
         Else
             reply = MsgBox("Ooops - - Punch_Log.txt missing, or no Courses set, or Reference Time not set." & vbCrLf _
             & "Run EVENT SETUP to load a Course, and a Reference Time, " & vbCrLf _
@@ -348,14 +349,14 @@ Public Class Daylight
         End If
         Dim DayDiff As Long
         ' DayDiff is minutes from the suggested date to the saved date. It is 0 when they match,
-        ' positive when the saved date is later and negative when it is earlier.
-        DayDiff = DateDiff(DateInterval.Minute, CDate(SUGGESTEDDATE), CDate(CHANGEDATE))
+        ' positive when the saved date is later and negative when it is earlier; 0 when none is saved.
+        If CHANGEDATE <> "" Then DayDiff = DateDiff(DateInterval.Minute, CDate(SUGGESTEDDATE), CDate(CHANGEDATE))
         Dim TimeOut As String
         Dim Hours As Double
         Hours = TIMESHIFT / 3600
         Dim FinishDiff, EarlyDiff As Long
         FinishDiff = DateDiff(DateInterval.Minute, CDate(EARLIESTPUNCH), CDate(FINALFINISHTIME))
-        EarlyDiff = DateDiff(DateInterval.Minute, CDate(EARLIESTPUNCH), CDate(SUGGESTEDDATE))
+        If IsDate(SUGGESTEDDATE) Then EarlyDiff = DateDiff(DateInterval.Minute, CDate(EARLIESTPUNCH), CDate(SUGGESTEDDATE))
         ' When a change date is saved, the earliest-punch offset is measured to it rather than to
         ' the suggestion.
         If CHANGEDATE <> "" Then EarlyDiff = DateDiff(DateInterval.Minute, CDate(EARLIESTPUNCH), CDate(CHANGEDATE))
