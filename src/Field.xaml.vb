@@ -596,7 +596,7 @@ Public Class Field
         For J = 1 To UBound(TAGLISTLINES)
             CURRENT_LINE = TAGLISTLINES(J)
             ' Collects the first field of every TAGLISTLINES line holding this tag between tabs.
-            ' Example: tag ACB5 on lines starting 0009 and 0012 gives "ACB5__0009,0012".
+            ' Example: tag ACB5 on lines starting 0009 and 0012 gives the line "0009,0012__ACB5".
             If InStr(1, CURRENT_LINE, BYTE1, CompareMethod.Binary) Then
                 StripToTab()
                 BYTE4 = BYTE4 & BYTE0 & ","
@@ -605,8 +605,8 @@ Public Class Field
 
         If BYTE4 = "__" And BYTE3 <> "" Then BYTE4 = BYTE4 & BYTE3 & ","
 
-        ' Len - 1 drops the trailing comma.
-        Y = BYTE2 & Strings.Left(BYTE4, Len(BYTE4) - 1) ' remove comma from team list
+        ' Len - 1 drops the trailing comma; the teams go before "__" and the tag after, as List1 is read.
+        Y = Mid(Strings.Left(BYTE4, Len(BYTE4) - 1), 3) & "__" & BYTE2 ' remove comma from team list
 
         X = List3.Items(I).ToString
         List3.Items.RemoveAt(I)
