@@ -251,6 +251,7 @@ Public Class Results
 		End If
 		' FormJustLoaded must be True before the width changes, so SizeChanged sets the matching
 		' height.
+		DoingFormLoad = False
 		FormJustLoaded = True
 		Me.Width *= SCREENMAG
 	End Sub
