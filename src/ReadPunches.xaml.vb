@@ -145,7 +145,9 @@ Public Class ReadPunches
         TagDataBase()
         ' PUNCHLINES is re-dimmed and refilled for every punch read (case 70), so the punch list
         ' is copied into PunchIDS, PunchValues and PunchStatus now. Returning here skips the
-        ' printing options, timer creation and size-ratio setup below.
+        ' printing options, Timer1's start and size-ratio setup below; the timers are made first,
+        ' as case 10 and Form_Unload use them.
+        AddHandlersInFormLoad()
         If UBound(PUNCHLINES) < 6 Then Exit Sub 'no valid Punchnum data
         ReDim PunchIDS(UBound(PUNCHLINES) - 5)
         ReDim PunchValues(UBound(PUNCHLINES) - 5)
@@ -167,8 +169,6 @@ Public Class ReadPunches
         Next
 
         LoadPrintingOptions()
-
-        AddHandlersInFormLoad()
 
         Timer1.IsEnabled = True
 
