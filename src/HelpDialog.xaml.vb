@@ -252,7 +252,7 @@ On Error Resume Next
         ' With the default 500 by 450 window this gives a 450 by 320 label, button tops at 358,
         ' Next at 180 and CLOSE at 348, the same as the XAML layout.
         Me.Label1.Width = Me.Width - 50
-        Me.Label1.Height = Me.Height - 130
+        Me.Label1.Height = Math.Max(0, Me.Height - 130)
         BackButton.Margin = New Thickness(BackButton.Margin.Left, Me.Height - 92, 0, 0)
         NextButton.Margin = New Thickness((Me.Width / 2) - 70, Me.Height - 92, 0, 0)
         MyCancelButton.Margin = New Thickness(Me.Width - 152, Me.Height - 92, 0, 0)

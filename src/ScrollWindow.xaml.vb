@@ -89,7 +89,7 @@ Public Class ScrollWindow
         ' events.
         If FirstLoad Then
             Label1.Width = Me.Width - 28
-            Label1.Height = Me.Height - 50
+            Label1.Height = Math.Max(0, Me.Height - 50)
             ' Layout is redone on the next Timer1 tick, which runs Label_Resize once and then
             ' disables itself.
             Timer1.IsEnabled = True

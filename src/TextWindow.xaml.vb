@@ -84,8 +84,8 @@ Public Class TextWindow
         ' Label mouse-move handlers check this flag and ignore moves while it is set.
         ResizeFlag = True
         ' Fixed margins; the default 500 by 500 window gives a 418 by 370 text box.
-        Text1.Width = (Width - 82)
-        Text1.Height = (Height - 130)
+        Text1.Width = Math.Max(0, Width - 82)
+        Text1.Height = Math.Max(0, Height - 130)
         ResizeFlag = False
     End Sub
 
