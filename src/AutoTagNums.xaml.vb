@@ -778,7 +778,7 @@ ElseIf002:
             Loop
 
             ' Rows past the last numbered team are cut back to their first 6 characters.
-            For J = I To UBound(TAGGFILE) - 5
+            For J = I To UBound(TAGGFILE) - 4
                 TAGGFILE(J + 3) = Strings.Left(TAGGFILE(J + 3), 6)
             Next
         End If
@@ -1197,7 +1197,7 @@ SetDefaults:
         If UBound(TaggData) < 6 Then Exit Sub
         ' ALLOCATED follows TAGGFILE indices. Entries 1 to 3 are header rows and are marked
         ' allocated so they are never filled.
-        ReDim ALLOCATED(UBound(TAGGFILE) - 2)
+        ReDim ALLOCATED(UBound(TAGGFILE) - 1)
         For I = 1 To 3
             ALLOCATED(I) = "A"
         Next
@@ -1768,7 +1768,7 @@ SetDefaults:
             Exit Sub
         End If
 
-        ReDim ALLOCATED(UBound(TAGGFILE) - 2)
+        ReDim ALLOCATED(UBound(TAGGFILE) - 1)
         For I = 1 To 3
             ALLOCATED(I) = "A"
         Next
@@ -1803,10 +1803,11 @@ SetDefaults:
                             ALLOCATED(J) = "A"
 
                             ' Two tags per team: the next row gets the same number with only
-                            ' category and course. If that row is already taken, the team stays
-                            ' open and the scan moves on to the next free row.
+                            ' category and course. If that row is already taken (here, or by
+                            ' MatchTeams, whose emptied TaggData shows it) or is the END: line,
+                            ' the team stays open and the scan moves on to the next free row.
                             If Option2.IsChecked Then
-                                If ALLOCATED(J + 1) = "U" Then
+                                If J + 1 < UBound(TAGGFILE) AndAlso ALLOCATED(J + 1) = "U" AndAlso TaggData(J - 2) <> "" Then
                                     CURRENT_LINE = TAGGFILE(J + 1)
 
                                     TABPOS = 1 : TABCOUNT()
