@@ -1803,11 +1803,11 @@ SetDefaults:
                             ALLOCATED(J) = "A"
 
                             ' Two tags per team: the next row gets the same number with only
-                            ' category and course. If that row is already taken (here, or by
-                            ' MatchTeams, whose emptied TaggData shows it) or is the END: line,
-                            ' the team stays open and the scan moves on to the next free row.
+                            ' category and course. If that row is already taken (its TaggData
+                            ' is emptied, here or by MatchTeams) or is the END: line, the team
+                            ' stays open and the scan moves on to the next free row.
                             If Option2.IsChecked Then
-                                If J + 1 < UBound(TAGGFILE) AndAlso ALLOCATED(J + 1) = "U" AndAlso TaggData(J - 2) <> "" Then
+                                If J + 1 < UBound(TAGGFILE) AndAlso TaggData(J - 2) <> "" Then
                                     CURRENT_LINE = TAGGFILE(J + 1)
 
                                     TABPOS = 1 : TABCOUNT()
